@@ -291,18 +291,18 @@ Public Class Form1
         Dim ofFile As String
         Dim precent As Double
         Dim outOf As Double
-        If status = NBX.NBXStatus.RECVEDVOICECLIP Then
+        If status = NBX.NBXStatus.MSGDOWNLOADED Then
             currentFile = data.Substring(data.LastIndexOf("\") + 1, data.Length - data.LastIndexOf("\") - 1)
             messageList.Items.Add(currentFile)
-        ElseIf status = NBX.NBXStatus.ERRORSOCKET And data <> "2" Then
+        ElseIf status = NBX.NBXStatus.MSGERROR And data <> "2" Then
             DoError("There was an error communicating with the NBX.  This is normally caused by an interrupted network connection, or an extremely long message." & vbCrLf & "The specific error code is 0x" & data & ".")
-        ElseIf status = NBX.NBXStatus.GETTINGMESSAGE Then
+        ElseIf status = NBX.NBXStatus.MSGNEWMESSAGE Then
             currentFile = data.Substring(0, data.IndexOf("_"))
             ofFile = data.Substring(data.IndexOf("_") + 1, data.Length - (data.IndexOf("_") + 1))
             Me.StatusTextBox.Text = "Downloading message " & currentFile & " of " & ofFile & "..."
             Me.StatusTextBox.Update()
             Me.downloadProgress.Value = 0
-        ElseIf status = NBX.NBXStatus.RECVREAD Then
+        ElseIf status = NBX.NBXStatus.MSGDOWNLOADING Then
             precent = Val(data.Substring(0, data.IndexOf("_")))
             outOf = Val(data.Substring(data.IndexOf("_") + 1, data.Length - (data.IndexOf("_") + 1)))
             If precent < 0 Then
@@ -459,11 +459,11 @@ Public Class Form1
                 Me.StatusTextBox.Text = "Connecting to NBX..."
                 Me.StatusTextBox.Update()
                 Me.TabControl1.Enabled = False
-                If NBX.NBXError.NONE <> theNBX.GetMessages(Val(MailboxNumberTextBox.Text), MailboxPasswordTextBox.Text, SaveToTextBox.Text, True) Then
+                If NBX.NBXError.NBXERROR_OK <> theNBX.GetMessages(Val(MailboxNumberTextBox.Text), MailboxPasswordTextBox.Text, SaveToTextBox.Text, True) Then
                     Select Case theNBX.GetLastError
-                        Case NBX.NBXError.PASSWORD
+                        Case NBX.NBXError.NBXERROR_BADCREDENTIALS
                             DoError("Cannot authenticate with given credentials. Check your mailbox number and password for accuracy.")
-                        Case NBX.NBXError.NOCONNECTION
+                        Case NBX.NBXError.NBXERROR_NOCONNECT
                             DoError("Cannot connect to NBX. Check the accuracy of the address for the NBX and your computer's network settings.")
                     End Select
                     e.Cancel = True
