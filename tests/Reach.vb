@@ -37,3 +37,26 @@ Module Reach
         Return True
     End Function
 End Module
+
+''' <summary>
+''' Opens the program's window as it starts (the licence refuses it), then sets up what the
+''' licensed part of Form1_Load sets up that a test needs: the NBX object for the Settings tab's
+''' address.
+''' </summary>
+Module Program
+    Function OpenForm1(ByVal store As String, Optional ByVal mailbox As String = "", Optional ByVal password As String = "") As WindowsApplication1.Form1
+        Dim settings As WindowsApplication1.My.MySettings = WindowsApplication1.My.MySettings.Default
+        settings.license = ""
+        settings.messageStore = store
+        settings.nbxIp = Device.Address
+        settings.extension = mailbox
+        settings.password = password
+        settings.Playlist = ""
+        settings.msgList = ""
+        Dim form As New WindowsApplication1.Form1
+        form.Show()
+        Application.DoEvents()
+        SetPrivate(form, "theNBX", New SollaRio.NBX(form.NBXAddressTextBox.Text, "", ""))
+        Return form
+    End Function
+End Module
