@@ -375,6 +375,7 @@ Public Class NBX
             sr = New StreamReader(theStream)
 
             theString = sr.ReadToEnd
+            sr.Close()
 
             While theString.IndexOf(":VERSION") <> -1
                 theString = theString.Remove(theString.IndexOf(":VERSION"), 26)
@@ -526,6 +527,7 @@ Public Class NBX
             Dim theStream As Stream = theResponse.GetResponseStream
             Dim sr As New StreamReader(theStream)
             theString = sr.ReadToEnd
+            sr.Close()
         Catch
 
             DoError(NBXError.NBXERROR_NBXBADRESPONSE)
@@ -579,6 +581,7 @@ Public Class NBX
             Dim theStream As Stream = theResponse.GetResponseStream()
             Dim sr As New StreamReader(theStream)
             theString = sr.ReadToEnd()
+            sr.Close()
         Catch
             DoError(NBXError.NBXERROR_NBXBADRESPONSE)
             Return NBXError.NBXERROR_NBXBADRESPONSE
@@ -812,6 +815,7 @@ Public Class NBX
             Dim theStream As Stream = theResponse.GetResponseStream()
             Dim sr As New StreamReader(theStream)
             theString = sr.ReadToEnd()
+            sr.Close()
         Catch
             DoError(NBXError.NBXERROR_NBXBADRESPONSE)
             Return NBXError.NBXERROR_NBXBADRESPONSE
@@ -882,6 +886,7 @@ Public Class NBX
             Dim theStream As Stream = theResponse.GetResponseStream()
             Dim sr As StreamReader = New StreamReader(theStream)
             theString = sr.ReadToEnd()
+            sr.Close()
         Catch
             DoError(NBXError.NBXERROR_NBXBADRESPONSE)
             Return NBXError.NBXERROR_NBXBADRESPONSE

@@ -5,8 +5,9 @@ Imports System.Threading
 
 ''' <summary>
 ''' Stand-in for an NBX phone system, which can't be had here: its IMAP voicemail service on port
-''' 143, speaking the dialect that SollaRio's NBX and IMAPMailBox read. It holds its state in a
-''' data folder: per mailbox, data\mailboxes\NUMBER\password and the voice messages as .wav files.
+''' 143, and its web administration on port 80 (AdminPages), in the dialect that SollaRio's NBX
+''' and IMAPMailBox read. It holds its state in a data folder: per mailbox,
+''' data\mailboxes\NUMBER\password and the voice messages as .wav files.
 ''' Usage: NBXDevice.exe DATAFOLDER [ADDRESS]   (ADDRESS defaults to 127.0.0.1)
 ''' </summary>
 Module Program
@@ -20,10 +21,12 @@ Module Program
             Return 2
         End If
         DataFolder = Path.GetFullPath(args(0))
+        Directory.CreateDirectory(DataFolder)
         Dim address As IPAddress = IPAddress.Parse(If(args.Length > 1, args(1), "127.0.0.1"))
         Dim imap As New TcpListener(address, 143)
         imap.Start()
-        Console.WriteLine("NBX stand-in listening on " & address.ToString & " (IMAP 143), data in " & DataFolder)
+        AdminPages.Start(address)
+        Console.WriteLine("NBX stand-in listening on " & address.ToString & " (IMAP 143, web administration 80), data in " & DataFolder)
         Do
             Dim client As TcpClient = imap.AcceptTcpClient()
             Dim session As New ImapSession(client)
