@@ -266,6 +266,7 @@ Public Class IMAPMailBox
         ' the first boundary, which is why the loop starts at 1.
         Dim theBoundary As String = "--" & Regex.Escape(boundary.Matches(theData).Item(boundary.Matches(theData).Count - 1).Groups(1).Value) & "(?!--)"
         Dim allparts As String() = Regex.Split(theData, theBoundary)
+        allparts(allparts.GetUpperBound(0)) = Regex.Split(allparts(allparts.GetUpperBound(0)), theBoundary.Replace("(?!--)", "--"))(0)
         Dim parentbody As String
         Dim loopcount As Integer = 0
         Msg.m_body = ""
@@ -339,6 +340,7 @@ Public Class IMAPMailBox
                     messagesToDelete = msgs
                     theLastError = IMAPERROR.IMAP_ERROR_MAILBOXREADONLY
                     RaiseEvent ErrorEvent(IMAPERROR.IMAP_ERROR_MAILBOXREADONLY)
+                    mystatus = prevstate
                     Return IMAPERROR.IMAP_ERROR_OK
                 Else
                     writeFailCounter = 0
@@ -427,7 +429,7 @@ Public Class IMAPMailBox
         For idx = 0 To messages.Count - 1
             existing.Add(messages.Item(idx).uniqueID)
         Next
-        Dim thisResponse As String
+        Dim thisResponse, uidResponse As String
         Dim theRegexMatches As MatchCollection
         Dim unreadMessages As New List(Of Integer)
         'GRAB LIST OF UNREAD MESSAGES FROM SERVER
@@ -436,7 +438,7 @@ Public Class IMAPMailBox
             ' sequence number from this response.
             LowlevelConnection.Send("? FETCH 1:" & foundmessages & " UID")
             LowlevelConnection.WaitForAll(750)
-            thisResponse = LowlevelConnection.GetLastResponse
+            uidResponse = LowlevelConnection.GetLastResponse
             LowlevelConnection.Send("? UID SEARCH UNSEEN")
             LowlevelConnection.WaitForAll(750)
             ' Every run of digits in the SEARCH reply is taken as an unread UID.
@@ -448,7 +450,7 @@ Public Class IMAPMailBox
             SyncUnread(unreadMessages)
         End If
         For idx = 1 To foundmessages
-            Dim thisUID = Regex.Match(thisResponse, "\*\s+" & idx & "\s+FETCH\s+\(UID\s+(\d+)\)").Groups(1).Value
+            Dim thisUID = Regex.Match(uidResponse, "\*\s+" & idx & "\s+FETCH\s+\(UID\s+(\d+)\)").Groups(1).Value
             Dim SearchForUID As Integer = GetMessageByID(CInt(thisUID))
             If thisUID > hightestfetch Then hightestfetch = CInt(thisUID)
             If thisUID < lowestfetch Then lowestfetch = CInt(thisUID)
