@@ -11,6 +11,8 @@ Imports System.IO
     Public Const DeadAddress As String = "127.0.0.32"
     Public Shared DataFolder As String
     Public Shared WorkFolder As String
+    ''' <summary>Where the winmm stand-in writes its line for each call.</summary>
+    Public Shared WinmmLog As String
     Private Shared deviceProcess As Process
 
     <OneTimeSetUp()> Public Sub StartDevice()
@@ -21,6 +23,8 @@ Imports System.IO
             If page.EndsWith(".html") Or page.EndsWith(".jpg") Then File.Copy(page, Path.Combine(WorkFolder, Path.GetFileName(page)))
         Next
         Environment.CurrentDirectory = WorkFolder
+        WinmmLog = Path.Combine(WorkFolder, "winmm.log")
+        Environment.SetEnvironmentVariable("WINMM_STANDIN_LOG", WinmmLog)
         DataFolder = Path.Combine(WorkFolder, "nbx")
         Dim start As New ProcessStartInfo("mono", """" & Path.Combine(built, "NBXDevice.exe") & """ """ & DataFolder & """ " & Address)
         start.UseShellExecute = False

@@ -26,6 +26,35 @@ Module Reach
         End If
     End Sub
 
+    ''' <summary>
+    ''' Answers the next modal dialog (a file dialog or an InputBox) with this text in its editable
+    ''' field and its Open or OK button, from a timer of the message loop that the dialog runs.
+    ''' </summary>
+    Sub AnswerNextDialog(ByVal answer As String)
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   Dim dialog As Form = Nothing
+                                   For Each open As Form In Application.OpenForms
+                                       If open.Modal And open.Visible Then dialog = open
+                                   Next
+                                   If dialog Is Nothing Then Return
+                                   timer.Stop()
+                                   Dim entry As Control = Find(dialog, Function(c) TypeOf c Is TextBox OrElse (c.GetType Is GetType(ComboBox) AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown))
+                                   entry.Text = answer
+                                   CType(Find(dialog, Function(c) TypeOf c Is Button AndAlso (c.Text.Replace("&", "") = "Open" Or c.Text = "OK")), Button).PerformClick()
+                               End Sub
+        timer.Start()
+    End Sub
+
+    Private Function Find(ByVal parent As Control, ByVal wanted As Func(Of Control, Boolean)) As Control
+        For Each child As Control In parent.Controls
+            If child.Visible And wanted(child) Then Return child
+            Dim inside As Control = Find(child, wanted)
+            If inside IsNot Nothing Then Return inside
+        Next
+        Return Nothing
+    End Function
+
     ''' <summary>Pumps the message loop until the condition holds or the seconds run out.</summary>
     Function PumpUntil(ByVal condition As Func(Of Boolean), ByVal seconds As Double) As Boolean
         Dim deadline As Date = Now.AddSeconds(seconds)
@@ -41,7 +70,7 @@ End Module
 ''' <summary>
 ''' Opens the program's window as it starts (the licence refuses it), then sets up what the
 ''' licensed part of Form1_Load sets up that a test needs: the NBX object for the Settings tab's
-''' address.
+''' address, and the tabs and the script settings menu enabled, which only the refusal disables.
 ''' </summary>
 Module Program
     Function OpenForm1(ByVal store As String, Optional ByVal mailbox As String = "", Optional ByVal password As String = "") As WindowsApplication1.Form1
@@ -53,10 +82,14 @@ Module Program
         settings.password = password
         settings.Playlist = ""
         settings.msgList = ""
+        settings.musicShuffle = False
+        settings.messageShuffle = False
         Dim form As New WindowsApplication1.Form1
         form.Show()
         Application.DoEvents()
         SetPrivate(form, "theNBX", New SollaRio.NBX(form.NBXAddressTextBox.Text, "", ""))
+        form.TabControl1.Enabled = True
+        form.EnterScriptSettingsToolStripMenuItem.Enabled = True
         Return form
     End Function
 End Module

@@ -141,8 +141,8 @@ Public Class Form1
 
         If fileOpen.ShowDialog() = Windows.Forms.DialogResult.OK Then
             PlayButton.Enabled = True
-            theDirectory = fileOpen.FileName.Substring(0, fileOpen.FileName.LastIndexOf("\"))
-            theFile = fileOpen.FileName.Substring(fileOpen.FileName.LastIndexOf("\") + 1, fileOpen.FileName.Length - fileOpen.FileName.LastIndexOf("\") - 1)
+            theDirectory = fileOpen.FileName.Substring(0, fileOpen.FileName.LastIndexOfAny(New Char() {"\"c, "/"c}))
+            theFile = fileOpen.FileName.Substring(fileOpen.FileName.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1, fileOpen.FileName.Length - fileOpen.FileName.LastIndexOfAny(New Char() {"\"c, "/"c}) - 1)
             If theDirectory <> Me.SaveToTextBox.Text Then
                 If Not My.Computer.FileSystem.FileExists(Me.SaveToTextBox.Text & theFile) Then
                     Try
@@ -175,8 +175,8 @@ Public Class Form1
 
         If fileOpen.ShowDialog() = Windows.Forms.DialogResult.OK Then
             PlayButton.Enabled = True
-            theDirectory = fileOpen.FileName.Substring(0, fileOpen.FileName.LastIndexOf("\"))
-            theFile = fileOpen.FileName.Substring(fileOpen.FileName.LastIndexOf("\") + 1, fileOpen.FileName.Length - fileOpen.FileName.LastIndexOf("\") - 1)
+            theDirectory = fileOpen.FileName.Substring(0, fileOpen.FileName.LastIndexOfAny(New Char() {"\"c, "/"c}))
+            theFile = fileOpen.FileName.Substring(fileOpen.FileName.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1, fileOpen.FileName.Length - fileOpen.FileName.LastIndexOfAny(New Char() {"\"c, "/"c}) - 1)
             If theDirectory <> Me.SaveToTextBox.Text Then
                 If Not My.Computer.FileSystem.FileExists(Me.SaveToTextBox.Text & theFile) Then
                     Try
@@ -601,7 +601,7 @@ Public Class Form1
             If newName.Contains(".") Then newName = newName.Substring(0, newName.LastIndexOf("."))
             newName &= strExt
             Try
-                My.Computer.FileSystem.RenameFile(Me.SaveToTextBox.Text & Me.messageList.Items.Item(selInd).ToString, newName)
+                My.Computer.FileSystem.MoveFile(Me.SaveToTextBox.Text & Me.messageList.Items.Item(selInd).ToString, Me.SaveToTextBox.Text & newName)
                 Me.messageList.Items.Item(selInd) = newName
             Catch
                 MsgBox("Bad filename or not enough permission.", MsgBoxStyle.Critical, "Error")
