@@ -70,7 +70,8 @@ End Module
 ''' <summary>
 ''' Opens the program's window as it starts (the licence refuses it), then sets up what the
 ''' licensed part of Form1_Load sets up that a test needs: the NBX object for the Settings tab's
-''' address, and the tabs and the script settings menu enabled, which only the refusal disables.
+''' address, the message interval from the settings, and the tabs and the script settings menu
+''' enabled, which only the refusal disables.
 ''' </summary>
 Module Program
     Function OpenForm1(ByVal store As String, Optional ByVal mailbox As String = "", Optional ByVal password As String = "") As WindowsApplication1.Form1
@@ -84,10 +85,12 @@ Module Program
         settings.msgList = ""
         settings.musicShuffle = False
         settings.messageShuffle = False
+        settings.messageInterval = 30
         Dim form As New WindowsApplication1.Form1
         form.Show()
         Application.DoEvents()
         SetPrivate(form, "theNBX", New SollaRio.NBX(form.NBXAddressTextBox.Text, "", ""))
+        form.messageTimer.Interval = settings.messageInterval * 1000
         form.TabControl1.Enabled = True
         form.EnterScriptSettingsToolStripMenuItem.Enabled = True
         Return form

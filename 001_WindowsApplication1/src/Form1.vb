@@ -750,7 +750,7 @@ Public Class Form1
 
         binarySize = firstZeroByte - nextLine
         ReDim returnData.fileData(binarySize)
-        Array.ConstrainedCopy(theData, nextLine, returnData.fileData, 0, binarySize)
+        Array.ConstrainedCopy(theData, nextLine, returnData.fileData, 0, binarySize + 1)
         Return returnData
     End Function
 
