@@ -77,6 +77,7 @@ Imports SollaRio
                                               Write(stream, Encoding.ASCII.GetBytes("one" & vbCrLf & "two" & vbCrLf))
                                           End Sub)
         Using client As New Telnet("127.0.0.1", port)
+            Assert.IsTrue(client.WaitFor("ready"))
             client.Timeout = 1
             Assert.IsFalse(client.WaitFor("never"))
             Assert.IsTrue(client.HasTimedOut)
@@ -84,7 +85,7 @@ Imports SollaRio
             client.HasTimedOut = False
             Assert.IsTrue(client.Send("hello"))
             Assert.IsTrue(client.WaitForAll(300))
-            Assert.AreEqual("ready" & vbCrLf & "one" & vbCrLf & "two" & vbCrLf, client.GetLastResponse)
+            Assert.AreEqual("one" & vbCrLf & "two" & vbCrLf, client.GetLastResponse)
         End Using
         Assert.IsFalse(New Telnet("127.0.0.1", port).isConnected)
     End Sub

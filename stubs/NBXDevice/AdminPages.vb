@@ -70,7 +70,7 @@ Module AdminPages
 
     Private Function IsAdministrator(ByVal user As System.Security.Principal.IPrincipal) As Boolean
         Dim identity As HttpListenerBasicIdentity = TryCast(If(user Is Nothing, Nothing, user.Identity), HttpListenerBasicIdentity)
-        Return identity IsNot Nothing AndAlso identity.Name = "administrator" AndAlso identity.Password = Setting("adminpassword", "") AndAlso identity.Password <> ""
+        Return identity IsNot Nothing AndAlso identity.Name = "administrator" AndAlso identity.Password = Setting("adminpassword", "")
     End Function
 
     ''' <summary>
@@ -78,7 +78,7 @@ Module AdminPages
     ''' and after, each line ending in CR LF; Nothing for a wrong password.
     ''' </summary>
     Private Function Billing(ByVal args() As String) As String
-        If args.Length < 5 OrElse args(1) <> Setting("billingpassword", "") OrElse args(1) = "" Then Return Nothing
+        If args.Length < 5 OrElse args(1) <> Setting("billingpassword", "") Then Return Nothing
         Dim from As New Date(CInt(args(2)), CInt(args(3)), CInt(args(4)))
         Dim page As New StringBuilder(CallsVersionLine)
         Dim file As String = Path.Combine(DataFolder, "calls.txt")

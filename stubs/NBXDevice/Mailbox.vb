@@ -30,7 +30,7 @@ Public Class Mailbox
     Public Shared Function Login(ByVal number As String, ByVal password As String) As Mailbox
         Dim folder As String = Path.Combine(Path.Combine(DataFolder, "mailboxes"), number)
         Dim passwordFile As String = Path.Combine(folder, "password")
-        If number = "" OrElse number.Contains(".") OrElse Not File.Exists(passwordFile) Then Return Nothing
+        If Not File.Exists(passwordFile) Then Return Nothing
         If File.ReadAllText(passwordFile).Trim <> password Then Return Nothing
         Return New Mailbox(number, folder)
     End Function
