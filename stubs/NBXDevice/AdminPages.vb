@@ -51,9 +51,13 @@ Module AdminPages
                     page = OptionList("name=""UserList""", Rows("users.txt"))
                 Case "/sec_cont/users/addcode.htm", "/sec_cont/users/remvcode.htm", "/sec_cont/users/actcodes.htm"
                     Dim codes As List(Of String()) = Rows("accountcodes.txt")
-                    If request.Url.AbsolutePath.Contains("remvcode") Then codes.RemoveAll(Function(code) code(0) = query("szAccountCode"))
-                    If request.Url.AbsolutePath.Contains("addcode") Then codes.Add(New String() {query("AccountCode"), query("AccountName"), query("Description"), If(query("IsPublic") = "on", "Yes", "No")})
-                    WriteRows("accountcodes.txt", codes)
+                    If request.Url.AbsolutePath.Contains("remvcode") Then
+                        codes.RemoveAll(Function(code) code(0) = query("szAccountCode"))
+                        WriteRows("accountcodes.txt", codes)
+                    ElseIf request.Url.AbsolutePath.Contains("addcode") Then
+                        codes.Add(New String() {query("AccountCode"), query("AccountName"), query("Description"), If(query("IsPublic") = "on", "Yes", "No")})
+                        WriteRows("accountcodes.txt", codes)
+                    End If
                     page = OptionList("name=AccountCodeList", codes)
                 Case "/sec_cont/system/sysspd.htm"
                     page = SpeedDials(query)
@@ -108,7 +112,7 @@ Module AdminPages
         Next
         If query("Modify.x") IsNot Nothing Then dials(query("SysSpeedDialList")) = New String() {query("SysSpeedDialList"), query("NewSpdDialNum"), query("NewAccountCode"), query("SpdDialComment")}
         If query("Remove.x") IsNot Nothing Then dials.Remove(query("SysSpeedDialList"))
-        WriteRows("speeddials.txt", New List(Of String())(dials.Values))
+        If query("Modify.x") IsNot Nothing Or query("Remove.x") IsNot Nothing Then WriteRows("speeddials.txt", New List(Of String())(dials.Values))
         Dim shown As New List(Of String())
         For index As Integer = 100 To 199
             Dim dial() As String = Nothing
@@ -136,8 +140,9 @@ Module AdminPages
         page.Append(TextField("Hour", If(now.Hour Mod 12 = 0, 12, now.Hour Mod 12), 42) & TextField("Minute", now.Minute, 42))
         page.Append("<SELECT NAME=ampm><OPTION VALUE=Option1" & If(now.Hour < 12, " SELECTED", "") & ">AM<OPTION VALUE=Option2" & If(now.Hour >= 12, " SELECTED", "") & ">PM</SELECT>" & vbCrLf)
         page.Append("<SELECT NAME=TimeZone>")
+        Dim current As String = Setting("timezone", DefaultTimeZone)
         For Each zone As String In TimeZones
-            page.Append("<OPTION VALUE=" & zone & If(zone = Setting("timezone", "GMT-0500"), " SELECTED", "") & ">" & zone)
+            page.Append("<OPTION VALUE=" & zone & If(zone = current, " SELECTED", "") & ">" & zone)
         Next
         page.Append("</SELECT>" & vbCrLf & "<INPUT TYPE=CHECKBOX NAME=DaylightSavings " & If(Setting("daylightsavings", "off") = "on", "CHECKED", "") & ">" & vbCrLf)
         Return page.Append("</FORM></BODY></HTML>").ToString

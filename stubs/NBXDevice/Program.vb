@@ -14,6 +14,7 @@ Module Program
     Public DataFolder As String
     ''' <summary>Every session takes this lock for each command, so the folder changes one at a time.</summary>
     Public ReadOnly StateLock As New Object
+    Public Const DefaultTimeZone As String = "GMT-0500"
 
     Function Main(ByVal args() As String) As Integer
         If args.Length < 1 Then
@@ -63,7 +64,7 @@ Module Program
     ''' hour more with daylight saving on.
     ''' </summary>
     Function ZoneOffset() As TimeSpan
-        Dim zone As String = Setting("timezone", "GMT-0500")
+        Dim zone As String = Setting("timezone", DefaultTimeZone)
         Dim minutes As Integer = CInt(zone.Substring(4, 2)) * 60 + CInt(zone.Substring(6, 2))
         If zone(3) = "-"c Then minutes = -minutes
         If Setting("daylightsavings", "off") = "on" Then minutes += 60
