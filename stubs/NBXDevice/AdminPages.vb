@@ -18,7 +18,6 @@ Module AdminPages
     Sub Start(ByVal address As IPAddress)
         Dim web As New HttpListener
         web.Prefixes.Add("http://" & address.ToString & ":80/")
-        web.AuthenticationSchemeSelectorDelegate = Function(request) If(request.Url.AbsolutePath.StartsWith("/sec_cont/"), AuthenticationSchemes.Basic, AuthenticationSchemes.Anonymous)
         web.Start()
         Dim worker As New Threading.Thread(Sub()
                                                Do
@@ -40,7 +39,7 @@ Module AdminPages
         If request.Url.AbsolutePath = "/htfs0/billing.txt" Then
             page = Billing(request.Url.Query.TrimStart("?"c).Split(","c))
             If page Is Nothing Then context.Response.StatusCode = 403
-        ElseIf request.Url.AbsolutePath.StartsWith("/sec_cont/") AndAlso Not IsAdministrator(context.User) Then
+        ElseIf request.Url.AbsolutePath.StartsWith("/sec_cont/") AndAlso Not IsAdministrator(request.Headers("Authorization")) Then
             context.Response.StatusCode = 401
             context.Response.AddHeader("WWW-Authenticate", "Basic realm=""NBX""")
         Else
@@ -72,9 +71,14 @@ Module AdminPages
         context.Response.Close()
     End Sub
 
-    Private Function IsAdministrator(ByVal user As System.Security.Principal.IPrincipal) As Boolean
-        Dim identity As HttpListenerBasicIdentity = TryCast(If(user Is Nothing, Nothing, user.Identity), HttpListenerBasicIdentity)
-        Return identity IsNot Nothing AndAlso identity.Name = "administrator" AndAlso identity.Password = Setting("adminpassword", "")
+    ''' <summary>
+    ''' Checks the Basic credentials here rather than through HttpListener's own challenge, which under
+    ''' Mono can stop the listener for good when the retry arrives on a new connection.
+    ''' </summary>
+    Private Function IsAdministrator(ByVal authorization As String) As Boolean
+        If authorization Is Nothing OrElse Not authorization.StartsWith("Basic ", StringComparison.OrdinalIgnoreCase) Then Return False
+        Dim credentials As String = Encoding.ASCII.GetString(Convert.FromBase64String(authorization.Substring(6).Trim))
+        Return credentials = "administrator:" & Setting("adminpassword", "")
     End Function
 
     ''' <summary>

@@ -131,8 +131,10 @@ Public Class ImapSession
                     "(""AUDIO"" ""WAV"" (""NAME"" """ & message.FileName & """ ""SIZE"" """ & size & """) NIL NIL ""BASE64"" " & (size + 2) \ 3 * 4 & ") ""MIXED""))" & vbCrLf
             Case "BODY[]"
                 Dim mime As String = MimeMessage(message)
-                message.Seen = True
-                box.Save()
+                If Not box.IsReadOnly Then
+                    message.Seen = True
+                    box.Save()
+                End If
                 Return reply & "BODY[] {" & mime.Length & "}" & vbCrLf & mime & ")" & vbCrLf
             Case "ENVELOPE"
                 Dim from As String = "((""NBX Voice Mail"" NIL ""voicemail"" ""nbx.local""))"
