@@ -31,6 +31,20 @@ Imports WindowsApplication1
         End Using
     End Sub
 
+    <Test()> Public Sub SaveKeepsTheDefaultsThatNoRunAssigned()
+        Dim settings As New WindowsApplication1.My.MySettings
+        settings.Playlist = "a.wav;"
+        settings.Save()
+        Dim written As IO.FileInfo = (From file In New IO.DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)).GetFiles("user.config", IO.SearchOption.AllDirectories) Order By file.LastWriteTimeUtc Descending).First
+        written.Delete()
+        settings = New WindowsApplication1.My.MySettings
+        settings.Playlist = "a.wav;"
+        settings.Save()
+        settings = New WindowsApplication1.My.MySettings
+        Assert.AreEqual("C:\NBXOHM\", settings.messageStore)
+        Assert.AreEqual(30, settings.messageInterval)
+    End Sub
+
     <Test()> Public Sub ScriptSettingsRoundTrip()
         Dim stored As String = String.Join(Chr(253), New String() {"www.example.com", "1 Main St", "Springfield", "Acme", "3", "40", "1990", "service", "Ann Lee", "retail", "hardware", "delivery"})
         WindowsApplication1.My.MySettings.Default.marketingSettings = stored

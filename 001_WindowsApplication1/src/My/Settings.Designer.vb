@@ -31,6 +31,17 @@ Namespace My
             End Get
         End Property
 
+        ''' <summary>
+        ''' Assigns each setting its own value before saving: Mono saves a setting that this run never
+        ''' assigned as an empty value, which would lose its default.
+        ''' </summary>
+        Public Overrides Sub Save()
+            For Each setting As Global.System.Configuration.SettingsProperty In Properties
+                Me(setting.Name) = Me(setting.Name)
+            Next
+            MyBase.Save()
+        End Sub
+
         <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("")> _
         Public Property license() As String
             Get
