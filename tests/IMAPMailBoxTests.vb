@@ -109,19 +109,21 @@ Imports SollaRio
     End Sub
 
     <Test()> Public Sub ReadStateFollowsBothWays()
-        Dim folder As String = Device.NewMailbox("4003", "pw", Device.Wav(800), Device.Wav(600))
+        Dim folder As String = Device.NewMailbox("4003", "pw", Device.Wav(800), Device.Wav(600), Device.Wav(700))
         box = New IMAPMailBox("4003", "pw", Device.Address)
         Assert.IsTrue(Ready())
         Dim uids As String = Path.Combine(folder, "uids")
-        File.WriteAllText(uids, File.ReadAllText(uids).Replace("2" & vbTab & "0", "2" & vbTab & "1"))
-        Assert.AreEqual(IMAPMailBox.IMAPERROR.IMAP_ERROR_OK, box.Update())
-        Assert.IsTrue(Saw("read 2", 1))
-        Assert.IsTrue(box(2).Read)
+        For Each uid As Integer In New Integer() {2, 3}
+            File.WriteAllText(uids, File.ReadAllText(uids).Replace(uid & vbTab & "0", uid & vbTab & "1"))
+            Assert.AreEqual(IMAPMailBox.IMAPERROR.IMAP_ERROR_OK, box.Update())
+            Assert.IsTrue(Saw("read " & uid, 1))
+            Assert.IsTrue(box(uid).Read)
+        Next
 
         box(1).Read = True
         box.UpdateReadMessages()
         Assert.AreEqual(IMAPMailBox.IMAPERROR.IMAP_ERROR_OK, box.Update())
-        Assert.AreEqual("1:1 2:1", DeviceFlags(folder))
+        Assert.AreEqual("1:1 2:1 3:1", DeviceFlags(folder))
     End Sub
 
     <Test()> Public Sub DeleteMessageAtOnceOrAtTheNextCheck()
@@ -167,5 +169,32 @@ Imports SollaRio
         Assert.AreEqual(IMAPMailBox.IMAPERROR.IMAP_ERROR_OK, box.Update())
         Assert.IsFalse(File.Exists(Path.Combine(folder, "message1.wav")))
         CollectionAssert.AreEqual(New Integer() {2}, box.GetAllIDs)
+    End Sub
+
+    <Test()> Public Sub DisposeAfterAReadOnlyDeleteWritesTheCache()
+        Dim folder As String = Device.NewMailbox("4007", "pw", Device.Wav(800))
+        File.WriteAllText(Path.Combine(folder, "readonly"), "")
+        box = New IMAPMailBox("4007", "pw", Device.Address)
+        Assert.IsTrue(Ready())
+        Assert.AreEqual(IMAPMailBox.IMAPERROR.IMAP_ERROR_OK, box.DeleteMessage(1))
+        Dim disposing As New Threading.Thread(AddressOf box.Dispose)
+        box = Nothing
+        disposing.IsBackground = True
+        disposing.Start()
+        Assert.IsTrue(disposing.Join(10000))
+        Assert.IsTrue(File.Exists("MBID4007.JMB"))
+    End Sub
+
+    <Test()> Public Sub ReadsTheDateOfAnNBXEastOfGMT()
+        Dim folder As String = Device.NewMailbox("4008", "pw", Device.Wav(800))
+        File.WriteAllText(Path.Combine(Device.DataFolder, "nbx.ini"), "timezone=GMT+0100")
+        Try
+            box = New IMAPMailBox("4008", "pw", Device.Address)
+            Assert.IsTrue(Saw("new 1"))
+            Dim written As Date = File.GetLastWriteTimeUtc(Path.Combine(folder, "message1.wav")).AddHours(1)
+            Assert.AreEqual(written.AddTicks(-(written.Ticks Mod TimeSpan.TicksPerSecond)), box(1).TimeStamp)
+        Finally
+            File.Delete(Path.Combine(Device.DataFolder, "nbx.ini"))
+        End Try
     End Sub
 End Class

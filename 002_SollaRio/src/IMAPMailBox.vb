@@ -248,12 +248,12 @@ Public Class IMAPMailBox
                 End If
             Else 'message is not marked changed
                 If unreadMsgs.Contains(thismessage.uniqueID) Then 'server says the message is unread
-                    thismessage.Read = False
+                    thismessage.hasbeenRead = False
                 Else
                     ' MessageRead fires only when the server reports read and the cached copy
                     ' was still unread.
                     If Not thismessage.Read Then RaiseEvent MessageRead(thismessage.uniqueID)
-                    thismessage.Read = True
+                    thismessage.hasbeenRead = True
                 End If
             End If
             messages(i) = thismessage
@@ -327,6 +327,7 @@ Public Class IMAPMailBox
                     theLastError = IMAPERROR.IMAP_ERROR_PANIC
                     mystatus = IMAPSTATUS.IMAP_STATUS_ERROR
                 ElseIf theResponse.ToLower.Contains("access is readonly") Then
+                    LowlevelConnection.Send("? LOGOUT")
                     ' After MAXWRITEFAILS consecutive read-only sessions the mailbox disposes
                     ' itself. Below that count the IDs stay queued in messagesToDelete for a
                     ' later check, and OK is returned.
@@ -471,11 +472,11 @@ Public Class IMAPMailBox
                     ' mailbox, host), 6 to 13 Sender and Reply-To, 14 to 17 the first To
                     ' address. Only the first address of each list is used.
                     theRegexMatches = Regex.Matches(thisResponse, "(?:""([^()].+?)"")|NIL")
-                    ' Keeps the text before the space that comes before the "-" of the zone
+                    ' Keeps the text before the last space, which comes before the zone
                     ' offset. For example, "Tue, 3 Mar 2015 10:00:00 -0500" gives "Tue, 3 Mar
                     ' 2015 10:00:00". en-US culture makes day and month names parse the same
                     ' on any machine.
-                    .m_date = DateTime.ParseExact(theRegexMatches.Item(0).Groups(1).Value.Substring(0, theRegexMatches.Item(0).Groups(1).Value.IndexOf("-") - 1), _
+                    .m_date = DateTime.ParseExact(theRegexMatches.Item(0).Groups(1).Value.Substring(0, theRegexMatches.Item(0).Groups(1).Value.LastIndexOf(" ")), _
                                                   "ddd, d MMM yyyy HH:mm:ss", _
                                                   New System.Globalization.CultureInfo("en-US", True))
                     .m_subject = theRegexMatches.Item(1).Groups(1).Value
