@@ -40,9 +40,9 @@ Imports SollaRio
     <Test()> Public Sub TelnetNegotiatesAndTalks()
         Dim answers As New List(Of Byte())
         Dim port As Integer = StartServer(Sub(stream)
-                                              ' WILL ECHO, WILL SGA, DO TERMINAL-TYPE, DO NAWS, DO option 99
-                                              Write(stream, New Byte() {IAC, 251, 1, IAC, 251, 3, IAC, 253, 24, IAC, 253, 31, IAC, 253, 99})
-                                              answers.Add(Receive(stream, 24))
+                                              ' WILL ECHO, WILL SGA, DO TERMINAL-TYPE, DO NAWS, DO option 99, WILL BINARY, DO BINARY
+                                              Write(stream, New Byte() {IAC, 251, 1, IAC, 251, 3, IAC, 253, 24, IAC, 253, 31, IAC, 253, 99, IAC, 251, 0, IAC, 253, 0})
+                                              answers.Add(Receive(stream, 30))
                                               ' SB TERMINAL-TYPE SEND
                                               Write(stream, New Byte() {IAC, 250, 24, 1, IAC, 240})
                                               answers.Add(Receive(stream, 10))
@@ -64,7 +64,7 @@ Imports SollaRio
             Assert.IsTrue(client.WaitFor("END"))
             CollectionAssert.AreEqual(New Long() {2000, 4000, -4103}, progress)
         End Using
-        CollectionAssert.AreEqual(New Byte() {IAC, 254, 1, IAC, 253, 3, IAC, 251, 24, IAC, 251, 31, IAC, 250, 31, 0, 80, 0, 25, IAC, 240, IAC, 252, 99}, answers(0))
+        CollectionAssert.AreEqual(New Byte() {IAC, 254, 1, IAC, 253, 3, IAC, 251, 24, IAC, 251, 31, IAC, 250, 31, 0, 80, 0, 25, IAC, 240, IAC, 252, 99, IAC, 254, 0, IAC, 252, 0}, answers(0))
         CollectionAssert.AreEqual(New Byte() {IAC, 250, 24, 0, 65, 78, 83, 73, IAC, 240}, answers(1))
         Assert.AreEqual("admin" & vbCrLf, Encoding.ASCII.GetString(answers(2)))
         Assert.AreEqual("ls" & vbCrLf, Encoding.ASCII.GetString(answers(3)))

@@ -129,10 +129,10 @@ Public Class Telnet : Implements IDisposable
             Case 0
                 If (cmd = tlntWILL) Then
                     debugPrint("IAC DONT BINARY" & vbCrLf)
-                    sendstr(Chr(tlntIAC) & Chr(254) & Chr(tlntECHO))
+                    sendstr(Chr(tlntIAC) & Chr(254) & Chr(0))
                 ElseIf (cmd = tlntDO) Then
                     debugPrint("IAC WONT BINARY" & vbCrLf)
-                    sendstr(Chr(tlntIAC) & Chr(tlntWONT) & Chr(tlntECHO))
+                    sendstr(Chr(tlntIAC) & Chr(tlntWONT) & Chr(0))
                     doEcho = False
                 End If
 
