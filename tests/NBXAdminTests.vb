@@ -41,6 +41,10 @@ Imports SollaRio
         Assert.AreEqual(65, calls(1).secondDuration)
         Assert.AreEqual("4455", calls(1).authCode)
         Assert.AreEqual("1002", calls(1).DestinationExtension)
+        Assert.AreEqual(NBX.NBXError.NBXERROR_OK, theNBX.GetCallData(Today.AddDays(-1)))
+        calls = theNBX.CallData
+        Assert.AreEqual(1, calls.Length)
+        Assert.AreEqual("5551212", calls(0).PartyCalled)
     End Sub
 
     <Test()> Public Sub GetCallDataErrors()

@@ -382,7 +382,7 @@ Public Class NBX
             End While
 
             tempArray = theString.Split(vbCr)
-            If tempArray.GetLength(0) < 3 Then
+            If tempArray.GetLength(0) < 2 Then
                 If CDRdate > Now Then
                     DoError(NBXError.NBXERROR_REQFUTUREDATA)
                     Return NBXError.NBXERROR_REQFUTUREDATA
