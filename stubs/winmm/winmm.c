@@ -2,7 +2,7 @@
  * Stand-in for Windows' winmm.dll, which can't be had here: the two calls the program makes.
  * It plays no sound. PlaySound waits for the length of the .wav it is given (the program plays
  * synchronously) and returns true, or returns false at once for a file it can't open or read as
- * a .wav. waveOutSetVolume keeps the volume and returns 0 (MMSYSERR_NOERROR). Each call prints one
+ * a .wav. waveOutSetVolume returns 0 (MMSYSERR_NOERROR). Each call prints one
  * line on stderr, or appends it to the file that WINMM_STANDIN_LOG names.
  * The name is opened as it is given, as Mono's own file calls do: a backslash is part of a file name.
  */
@@ -12,8 +12,6 @@
 #include <stdlib.h>
 #include <string.h>
 #include <unistd.h>
-
-static uint32_t volume = 0xFFFFFFFF;
 
 static void note(const char *format, ...)
 {
@@ -71,9 +69,8 @@ int PlaySound(const char *name, int hmod, int flags)
     return 1;
 }
 
-int waveOutSetVolume(int device, uint32_t new_volume)
+int waveOutSetVolume(int device, uint32_t volume)
 {
-    volume = new_volume;
     note("waveOutSetVolume %d: 0x%08X", device, volume);
     return 0;
 }
