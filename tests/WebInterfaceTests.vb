@@ -77,6 +77,8 @@ Imports WindowsApplication1
             StringAssert.Contains("""" & link & """", main)
         Next
         CollectionAssert.AreEqual(File.ReadAllBytes("nbxohmlogo.jpg"), Fetch("nbxohmlogo.jpg"))
+        ' Only this computer reaches it: another address of the machine is refused.
+        Assert.Catch(Of WebException)(Sub() WebRequest.Create("http://127.0.0.2:10406/").GetResponse())
     End Sub
 
     <Test()> Public Sub UploadedSongsAndMessagesAreStoredAndListed()

@@ -637,7 +637,7 @@ Public Class Form1
             canGoScriptTab = False
             Exit Sub
         End Try
-        webServer.Prefixes.Add("http://+:10406/")
+        webServer.Prefixes.Add("http://127.0.0.1:10406/")
         webServer.AuthenticationSchemeSelectorDelegate = _
             New AuthenticationSchemeSelector(AddressOf AuthenticationSchemeForClient)
         Try
