@@ -61,9 +61,9 @@ Imports WindowsApplication1
     End Function
 
     ''' <summary>The form's POST as a browser sends it: the file under the input named "file".</summary>
-    Private Shared Function Upload(ByVal fileName As String, ByVal data() As Byte) As Byte()
+    Private Shared Function Upload(ByVal fileName As String, ByVal data() As Byte, Optional ByVal type As String = "audio/wav") As Byte()
         Dim body As New MemoryStream
-        Dim head() As Byte = Encoding.ASCII.GetBytes("--TestBoundary42" & vbCrLf & "Content-Disposition: form-data; name=""file""; filename=""" & fileName & """" & vbCrLf & "Content-Type: audio/wav" & vbCrLf & vbCrLf)
+        Dim head() As Byte = Encoding.ASCII.GetBytes("--TestBoundary42" & vbCrLf & "Content-Disposition: form-data; name=""file""; filename=""" & fileName & """" & vbCrLf & "Content-Type: " & type & vbCrLf & vbCrLf)
         Dim tail() As Byte = Encoding.ASCII.GetBytes(vbCrLf & "--TestBoundary42--" & vbCrLf)
         body.Write(head, 0, head.Length)
         body.Write(data, 0, data.Length)
@@ -93,6 +93,13 @@ Imports WindowsApplication1
         Fetch("upload", Upload("hello.wav", message))
         CollectionAssert.AreEqual(message, File.ReadAllBytes(store & "hello.wav"))
         CollectionAssert.AreEqual(New String() {"hello.wav"}, form.messageList.Items)
+
+        ' A file that the browser labels otherwise is stored too; with no file chosen the page comes again.
+        Dim other() As Byte = Device.Wav(900, 9)
+        Fetch("upload", Upload("other.wma", other, "application/octet-stream"))
+        CollectionAssert.AreEqual(other, File.ReadAllBytes(store & "other.wma"))
+        StringAssert.Contains("enctype=""multipart/form-data""", Encoding.UTF8.GetString(Fetch("upload", Upload("", New Byte() {}, "application/octet-stream"))))
+        CollectionAssert.AreEqual(New String() {"hello.wav", "other.wma"}, form.messageList.Items)
     End Sub
 
     Private Sub AddSongs(ByVal list As ListBox, ByVal ParamArray names() As String)

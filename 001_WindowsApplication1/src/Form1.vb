@@ -696,11 +696,12 @@ Public Class Form1
 
                                 br.Close()
                                 Dim Data As bodyInfo = GrabMimeBinary(bodyBuffer)
-                                If Data.tagName = "file" Then
+                                If Data.tagName = "file" And Data.fileName <> "" Then
                                     My.Computer.FileSystem.WriteAllBytes(Me.SaveToTextBox.Text & Data.fileName, Data.fileData, False)
                                 End If
                                 ReDim requestParts(3)
                                 requestParts(0) = "CMD"
+                                If Data.fileName = "" Then requestParts(0) = "GO" 'no file chosen: the add page again
                                 If AddSongOrMessage Then
                                     requestParts(1) = "ADDSONG"
                                 Else
@@ -740,11 +741,11 @@ Public Class Form1
         returnData.tagName = StringSection(theString, theString.IndexOf("name=") + 6, """;")
         returnData.fileName = StringSection(theString, theString.IndexOf("filename=") + 10, """" & vbCrLf)
         returnData.fileName = returnData.fileName.Substring(returnData.fileName.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
-        nextLine = IndexOfStringInByteArray(theData, "Type: audio/", 0)
+        nextLine = IndexOfStringInByteArray(theData, "Type: ", 0)
         nextLine = IndexOfStringInByteArray(theData, vbCrLf, nextLine) + vbCrLf.Length
-        While theData(nextLine) = 13
+        If theData(nextLine) = 13 Then
             nextLine = nextLine + 2
-        End While
+        End If
 
         firstZeroByte = IndexOfStringInByteArray(theData, boundary, nextLine) - 3
 
