@@ -169,6 +169,13 @@ Imports WindowsApplication1
         For i As Integer = 1 To 5
             Assert.AreNotEqual(lines(i - 1), lines(i))
         Next
+
+        form.MessagesIsLinear.Checked = True
+        form.messageList.Items.Add("missing.wav")
+        SetPrivate(form, "messageIndex", 2)
+        CallPrivate(form, "messageTimer_Tick", form.messageTimer, EventArgs.Empty)
+        CollectionAssert.AreEqual(messages, form.messageList.Items)
+        Assert.AreEqual("ERROR: missing.wav could not be found, and was removed from the message list.", form.sysTray.BalloonTipText)
         Click("StopButton_Click")
         Assert.IsFalse(form.messageTimer.Enabled)
     End Sub

@@ -10,6 +10,7 @@ Public Class Form1
     Declare Auto Function PlaySound Lib "winmm.dll" (ByVal name As String, ByVal hmod As Integer, ByVal flags As Integer) As Integer
     Public Const SND_SYNC As Integer = &H0 'synchronous playback
     Public Const SND_FILENAME As Integer = &H20000 'name is a file name
+    Public Const SND_NODEFAULT As Integer = &H2 'no default sound when the file can't be played
     Dim quit As Boolean = False
     Dim musicIndex As Integer = 0
     Dim messageIndex As Integer = -1
@@ -535,7 +536,7 @@ Public Class Form1
             Me.MessagePlayingLabel.Update()
             Me.TabControl1.Enabled = False
             Try
-                PlaySound(Me.SaveToTextBox.Text & messageList.Items(messageIndex), 0, SND_FILENAME)
+                If PlaySound(Me.SaveToTextBox.Text & messageList.Items(messageIndex), 0, SND_FILENAME Or SND_NODEFAULT) = 0 Then Throw New FileNotFoundException()
             Catch
                 DoError(messageList.Items(messageIndex) & " could not be found, and was removed from the message list.")
                 messageList.Items.RemoveAt(messageIndex)
