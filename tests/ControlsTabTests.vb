@@ -40,6 +40,8 @@ Imports WindowsApplication1
             form.NBXAddressTextBox.Text = Device.DeadAddress
             Assert.IsFalse(EnterControlsTab(form))
             StringAssert.StartsWith("ERROR: Cannot connect to NBX.", form.sysTray.BalloonTipText)
+            form.SaveToTextBox.Text = ""
+            Assert.IsFalse(EnterControlsTab(form))
             Assert.AreEqual(0, form.messageList.Items.Count)
         End Using
     End Sub

@@ -82,7 +82,7 @@ Public Class Form1
             If musicList.Items.Count > 1 Then UpMusicButton.Enabled = True : DownMusicButton.Enabled = True
             If messageList.Items.Count > 1 Then UpMessageButton.Enabled = True : DownMessageButton.Enabled = True
             intervalLabel.Text = Trim(Str(Me.TrackBar1.Value))
-            If My.Settings.messageStore.Length > 0 And My.Settings.messageStore(My.Settings.messageStore.Length - 1) <> "\" Then
+            If My.Settings.messageStore.Length > 0 AndAlso My.Settings.messageStore(My.Settings.messageStore.Length - 1) <> "\" Then
                 My.Settings.messageStore &= "\"
                 Me.SaveToTextBox.Text &= "\"
             End If
@@ -444,7 +444,7 @@ Public Class Form1
                     DoError("Not a valid file storage location.")
                     e.Cancel = True
                 End If
-                If SaveToTextBox.Text.Length > 0 And SaveToTextBox.Text(SaveToTextBox.Text.Length - 1) <> "\" Then
+                If SaveToTextBox.Text.Length > 0 AndAlso SaveToTextBox.Text(SaveToTextBox.Text.Length - 1) <> "\" Then
                     Me.SaveToTextBox.Text &= "\"
                 End If
                 If My.Computer.FileSystem.DirectoryExists(Me.SaveToTextBox.Text) = False Then
