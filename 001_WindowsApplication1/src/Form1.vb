@@ -967,7 +967,7 @@ Public Class Form1
                     If Me.TabControl1.SelectedIndex = 0 Then Me.TabControl1.SelectTab(1)
                     Dim selInd As Integer = Val(requestParts(2))
                     Dim tempString As String
-                    If selInd > 0 Then
+                    If selInd > 0 And selInd < musicList.Items.Count Then
                         tempString = musicList.Items.Item(selInd - 1)
                         musicList.Items.Item(selInd - 1) = musicList.Items.Item(selInd)
                         musicList.Items.Item(selInd) = tempString
@@ -990,7 +990,7 @@ Public Class Form1
                     If Me.TabControl1.SelectedIndex = 0 Then Me.TabControl1.SelectTab(1)
                     Dim selInd As Integer = Val(requestParts(2))
                     Dim tempString As String
-                    If selInd < musicList.Items.Count - 1 Then
+                    If selInd >= 0 And selInd < musicList.Items.Count - 1 Then
                         tempString = musicList.Items.Item(selInd + 1)
                         musicList.Items.Item(selInd + 1) = musicList.Items.Item(selInd)
                         musicList.Items.Item(selInd) = tempString
@@ -1013,7 +1013,7 @@ Public Class Form1
                     If Me.TabControl1.SelectedIndex = 0 Then Me.TabControl1.SelectTab(1)
                     Dim selInd As Integer = Val(requestParts(2))
                     Dim tempString As String
-                    If selInd > 0 Then
+                    If selInd > 0 And selInd < messageList.Items.Count Then
                         tempString = messageList.Items.Item(selInd - 1)
                         messageList.Items.Item(selInd - 1) = messageList.Items.Item(selInd)
                         messageList.Items.Item(selInd) = tempString
@@ -1036,7 +1036,7 @@ Public Class Form1
                     If Me.TabControl1.SelectedIndex = 0 Then Me.TabControl1.SelectTab(1)
                     Dim selInd As Integer = Val(requestParts(2))
                     Dim tempString As String
-                    If selInd < messageList.Items.Count - 1 Then
+                    If selInd >= 0 And selInd < messageList.Items.Count - 1 Then
                         tempString = messageList.Items.Item(selInd + 1)
                         messageList.Items.Item(selInd + 1) = messageList.Items.Item(selInd)
                         messageList.Items.Item(selInd) = tempString
