@@ -186,7 +186,7 @@ Imports WindowsApplication1
     End Sub
 
     <Test()> Public Sub UnknownRequestIsLogged()
-        Assert.IsNull(Fetch("CMD_DANCE", Nothing, 2))
+        Assert.IsEmpty(Fetch("CMD_DANCE", Nothing, 2))
         Assert.AreEqual("ERROR: There is something funny going on with a webclient at 127.0.0.1", form.sysTray.BalloonTipText)
         StringAssert.Contains("ERROR: There is something funny going on with a webclient at 127.0.0.1 at ", File.ReadAllText("nbxohmlog.txt"))
     End Sub

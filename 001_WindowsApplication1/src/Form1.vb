@@ -692,6 +692,8 @@ Public Class Form1
                                     bodyBuffer = br.ReadBytes(request.ContentLength64)
                                 Catch
                                     DoError("There is something funny going on with a webclient at " & request.RemoteEndPoint.Address.ToString)
+                                    br.Close()
+                                    response.Close()
                                     Continue Do
                                 End Try
 
@@ -715,6 +717,7 @@ Public Class Form1
                             End If
                         Case Else
                             DoError("There is something funny going on with a webclient at " & request.RemoteEndPoint.Address.ToString)
+                            response.Close()
                     End Select
 
                 Else
@@ -1057,6 +1060,7 @@ Public Class Form1
                     output.Close()
                 Case Else
                     DoError("There is something funny going on with a webclient at " & request.RemoteEndPoint.Address.ToString)
+                    response.Close()
             End Select
         ElseIf requestParts(0) = "GO" Then
             Select Case requestParts(1)
@@ -1177,9 +1181,11 @@ Public Class Form1
                     output.Close()
                 Case Else
                     DoError("There is something funny going on with a webclient at " & request.RemoteEndPoint.Address.ToString)
+                    response.Close()
             End Select
         Else
             DoError("There is something funny going on with a webclient at " & request.RemoteEndPoint.Address.ToString)
+            response.Close()
         End If
     End Sub
 
