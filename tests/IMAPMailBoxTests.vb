@@ -148,6 +148,8 @@ Imports SollaRio
         box = New IMAPMailBox("4005", "wrong", Device.Address)
         Assert.AreEqual(IMAPMailBox.IMAPERROR.IMAP_ERROR_INPROGRESS, box.Update())
         Assert.IsTrue(Saw("error IMAP_ERROR_BADCRDENTIALS", 60))
+        ' The mailbox disposes itself and, as any Dispose does, writes its cache.
+        Assert.IsTrue(PumpUntil(Function() File.Exists("MBID4005.JMB"), 10))
 
         Dim dead As New IMAPMailBox("4005", "pw", Device.DeadAddress)
         Assert.IsTrue(PumpUntil(Function() dead.LastError = IMAPMailBox.IMAPERROR.IMAP_ERROR_CANTCONNECT, 10))

@@ -164,7 +164,7 @@ Public Class IMAPMailBox
                 If timer = 1400 Then Exit Do
             Loop
             mystatus = IMAPSTATUS.IMAP_STATUS_DISPOSED
-            CheckMessagesThread.Abort()
+            If CheckMessagesThread IsNot Threading.Thread.CurrentThread Then CheckMessagesThread.Abort()
             If LowlevelConnection.isConnected() Then
                 LowlevelConnection.WaitForAll(750)
                 LowlevelConnection.Send("? LOGOUT")
@@ -176,6 +176,8 @@ Public Class IMAPMailBox
             messagesToDelete = Nothing
             messages = Nothing
             CheckForNew = Nothing
+            ' Called from the check itself, the check ends here, once all is torn down.
+            If CheckMessagesThread Is Threading.Thread.CurrentThread Then CheckMessagesThread.Abort()
         End If
     End Sub
 
@@ -318,12 +320,14 @@ Public Class IMAPMailBox
         Else
             LowlevelConnection.Send("ready" & vbCrLf, "? LOGIN " & QuoteImapString(m_username) & " " & QuoteImapString(m_password))
             If Not LowlevelConnection.Send("completed" & vbCrLf, "? Select INBOX") Then
+                LowlevelConnection.Send("? LOGOUT")
                 theLastError = IMAPERROR.IMAP_ERROR_BADCRDENTIALS
                 mystatus = IMAPSTATUS.IMAP_STATUS_ERROR
             Else
                 LowlevelConnection.WaitFor("completed" & vbCrLf)
                 Dim theResponse As String = LowlevelConnection.GetLastResponse
                 If theResponse = "" Then
+                    LowlevelConnection.Send("? LOGOUT")
                     theLastError = IMAPERROR.IMAP_ERROR_PANIC
                     mystatus = IMAPSTATUS.IMAP_STATUS_ERROR
                 ElseIf theResponse.ToLower.Contains("access is readonly") Then
@@ -399,6 +403,7 @@ Public Class IMAPMailBox
             mystatus = IMAPSTATUS.IMAP_STATUS_ERROR
             theLastError = IMAPERROR.IMAP_ERROR_BADCRDENTIALS
             RaiseEvent ErrorEvent(IMAPERROR.IMAP_ERROR_BADCRDENTIALS)
+            LowlevelConnection.Send("? LOGOUT")
             Me.Dispose()
             Exit Sub
         End If
@@ -408,6 +413,7 @@ Public Class IMAPMailBox
             mystatus = IMAPSTATUS.IMAP_STATUS_ERROR
             theLastError = IMAPERROR.IMAP_ERROR_PANIC
             RaiseEvent ErrorEvent(IMAPERROR.IMAP_ERROR_PANIC)
+            LowlevelConnection.Send("? LOGOUT")
             Me.Dispose()
             Exit Sub
         ElseIf theResponse.ToLower.Contains("access is readonly") Then
@@ -415,6 +421,7 @@ Public Class IMAPMailBox
             If writeFailCounter = MAXWRITEFAILS Then
                 theLastError = IMAPERROR.IMAP_ERROR_MAXWRITEFAILS
                 RaiseEvent ErrorEvent(IMAPERROR.IMAP_ERROR_MAXWRITEFAILS)
+                LowlevelConnection.Send("? LOGOUT")
                 Me.Dispose()
                 Exit Sub
             End If
