@@ -138,6 +138,7 @@ Imports SollaRio
         box = New IMAPMailBox("4004", "pw", Device.Address, "143", True, "MBID", 2)
         Assert.IsTrue(Ready())
         Assert.AreEqual(IMAPMailBox.IMAPERROR.IMAP_ERROR_OK, box.DeleteMessage(2))
+        Assert.AreEqual(IMAPMailBox.IMAPERROR.IMAP_ERROR_OK, box.DeleteMessage(2))
         Assert.IsEmpty(box.GetAllIDs)
         Assert.IsTrue(File.Exists(Path.Combine(folder, "message2.wav")))
         Assert.IsTrue(PumpUntil(Function() Not File.Exists(Path.Combine(folder, "message2.wav")), 30))

@@ -604,9 +604,9 @@ Public Class IMAPMailBox
     End Property
     Public ReadOnly Property GetAllIDs() As Integer()
         Get
-            ' The upper bound excludes queued deletes. For example, 10 cached messages with 2
-            ' queued give upper bound 7, which means 8 slots.
-            Dim allIDs(messages.Count - (messagesToDelete.Count + 1)) As Integer
+            ' Sized for every cached message, then cut to those that are not queued for delete.
+            ' A queued ID that is no longer cached, or is queued twice, takes no slot.
+            Dim allIDs(messages.Count - 1) As Integer
             Dim nextid As Integer = 0
             For i As Integer = 0 To messages.Count - 1
                 If Not messagesToDelete.Contains(messages.Item(i).ID) Then
@@ -614,6 +614,7 @@ Public Class IMAPMailBox
                     nextid += 1
                 End If
             Next
+            ReDim Preserve allIDs(nextid - 1)
             Return allIDs
         End Get
     End Property
