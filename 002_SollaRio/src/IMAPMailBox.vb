@@ -263,6 +263,14 @@ Public Class IMAPMailBox
     End Sub
     Private Sub FillBody(ByRef Msg As message, ByVal theData As String)
         Dim boundary As New Regex("boundary=""(.*?)""")
+        If boundary.Matches(theData).Count = 0 Then
+            ' A single-part message has no boundary: its body is the text after its headers,
+            ' within the IMAP literal {size} that holds the message.
+            Dim literal As Match = Regex.Match(theData, "\{(\d+)\}" & vbCrLf)
+            Dim whole As String = theData.Substring(literal.Index + literal.Length, CInt(literal.Groups(1).Value))
+            Msg.m_body = whole.Substring(whole.IndexOf(vbCrLf & vbCrLf) + 4)
+            Return
+        End If
         ' Splits on the last boundary declared in the data. The (?!--) lookahead keeps the
         ' closing "--boundary--" from acting as a split point. Part 0 is the headers before
         ' the first boundary, which is why the loop starts at 1.
