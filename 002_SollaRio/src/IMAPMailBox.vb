@@ -457,9 +457,9 @@ Public Class IMAPMailBox
             uidResponse = LowlevelConnection.GetLastResponse
             LowlevelConnection.Send("? UID SEARCH UNSEEN")
             LowlevelConnection.WaitForAll(750)
-            ' Every run of digits in the SEARCH reply is taken as an unread UID.
+            ' Every run of digits in the "* SEARCH" line of the reply is taken as an unread UID.
             Dim rgx As New Regex("(\d+)(?!=:\d)")
-            theRegexMatches = rgx.Matches(LowlevelConnection.GetLastResponse)
+            theRegexMatches = rgx.Matches(Regex.Match(LowlevelConnection.GetLastResponse, "\*\s+SEARCH[^\r\n]*").Value)
             For Each m As Match In theRegexMatches
                 unreadMessages.Add(CInt(m.Groups(0).Value))
             Next
