@@ -129,6 +129,15 @@ Imports SollaRio
         Assert.That((theNBX.Time - New Date(2025, 3, 4, 15, 7, 0)).TotalMinutes, NUnit.Framework.Is.InRange(0, 1))
         theNBX.Time = New Date(2025, 3, 4, 0, 30, 0)
         Assert.That((theNBX.Time - New Date(2025, 3, 4, 0, 30, 0)).TotalMinutes, NUnit.Framework.Is.InRange(0, 1))
+        ' Morning stays morning whatever the machine's language calls it.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ja-JP")
+        Try
+            theNBX.Time = New Date(2025, 3, 4, 9, 15, 0)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.That((theNBX.Time - New Date(2025, 3, 4, 9, 15, 0)).TotalMinutes, NUnit.Framework.Is.InRange(0, 1))
     End Sub
 
     <Test()> Public Sub CallsNeedThePasswordsAndTheRightOne()

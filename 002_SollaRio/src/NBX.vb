@@ -712,7 +712,7 @@ Public Class NBX
                 Dim theAddress As String
                 Dim lookvar As Integer
                 Dim DSTString As String
-                If value.ToString("tt") = "AM" Then
+                If value.Hour < 12 Then
                     isAm = "Option1"
                 Else
                     isAm = "Option2"
@@ -733,7 +733,7 @@ Public Class NBX
                 End If
 
 
-                theAddress = "http://" & nbxAddress & "/sec_cont/system/datetime.htm?Month=" & value.Month & "&Day=" & value.Day & "&Year=" & value.Year & "&Hour=" & value.Hour Mod 12 & "&Minute=" & value.Minute & "&ampm=" & isAm & "&TimeZone=" & theTZString & DSTString & "&Ok.x=54&Ok.y=10"
+                theAddress = "http://" & nbxAddress & "/sec_cont/system/datetime.htm?Month=" & value.Month & "&Day=" & value.Day & "&Year=" & value.Year & "&Hour=" & value.ToString("%h") & "&Minute=" & value.Minute & "&ampm=" & isAm & "&TimeZone=" & theTZString & DSTString & "&Ok.x=54&Ok.y=10"
                 theStringa = theClient.DownloadString(theAddress)
             Catch
                 lastError = NBXError.NBXERROR_NBXBADRESPONSE

@@ -128,10 +128,11 @@ Module AdminPages
 
     ''' <summary>
     ''' The device's clock: its date and time (12-hour), time zone and daylight saving. A request
-    ''' with Ok.x sets them; the clock then runs on from the time set.
+    ''' with Ok.x sets them, with an hour of 1 to 12 as the form shows it; the clock then runs on
+    ''' from the time set.
     ''' </summary>
     Private Function Clock(ByVal query As Specialized.NameValueCollection) As String
-        If query("Ok.x") IsNot Nothing Then
+        If query("Ok.x") IsNot Nothing AndAlso CInt(query("Hour")) >= 1 AndAlso CInt(query("Hour")) <= 12 Then
             SetSetting("timezone", query("TimeZone").Replace(" ", "+"))
             SetSetting("daylightsavings", If(query("DaylightSavings") = "on", "on", "off"))
             Dim hour As Integer = CInt(query("Hour")) Mod 12 + If(query("ampm") = "Option2", 12, 0)
