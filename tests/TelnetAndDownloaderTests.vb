@@ -122,7 +122,7 @@ Imports SollaRio
                                               statuses.Add(status.ToString & " " & data)
                                           End SyncLock
                                       End Sub
-        Assert.AreEqual(URLDownloader.DownloaderResponse.BADPAGE, downloader.DownloadAsString(site & "page.html"))
+        Assert.AreEqual(URLDownloader.DownloaderResponse.DOWNLOADING, downloader.DownloadAsString(site & "page.html"))
         Assert.IsTrue(PumpUntil(Function() statuses.Any(Function(s) s.StartsWith("FINISHED")), 10))
         StringAssert.IsMatch("^DOWNLOADING \d+$", statuses(0))
         Assert.AreEqual("FINISHED " & text, statuses.Last)

@@ -33,13 +33,14 @@ Public Class URLDownloader
     ''' Downloads the specified file into a string
     ''' </summary>
     ''' <param name="URL">The URL to download</param>
-    ''' <returns>IF IT WORKS NOTHING, ELSE A BADPAGE</returns>
+    ''' <returns>DOWNLOADING once the download has started, else BADPAGE</returns>
     ''' <remarks></remarks>
     Public Function DownloadAsString(ByVal URL As String) As DownloaderResponse
         Try
             ' Only a malformed URL or a busy client is caught here; network failures arrive later
             ' through Status.
             theWebClient.DownloadStringAsync(New System.Uri(URL))
+            Return DownloaderResponse.DOWNLOADING
         Catch ex As Exception
             Return DownloaderResponse.BADPAGE
         End Try
