@@ -223,6 +223,7 @@ Public Class NBX
                     System.Threading.Thread.Sleep(200)
                     timer += 200
                 End While
+                theFinder.Close()
 
                 If theFinder.IsAddressFound Then
                     theAddress = theFinder.Address
@@ -1098,7 +1099,11 @@ Public Class NBX
         Private Sub ReceiveCallback(ByVal ar As IAsyncResult)
 
             Dim RemoteEP As System.Net.IPEndPoint = CType(ar.AsyncState, udpstate).e
-            CType(ar.AsyncState, udpstate).u.EndReceive(ar, RemoteEP)
+            Try
+                CType(ar.AsyncState, udpstate).u.EndReceive(ar, RemoteEP)
+            Catch
+                Return 'closed before an NBX answered
+            End Try
             theClient.DropMulticastGroup(System.Net.IPAddress.Parse("224.0.1.59"))
             m_address = RemoteEP.Address.ToString()
             nbxFound = True
@@ -1107,6 +1112,11 @@ Public Class NBX
         End Sub
 
         Public Event FoundNBX(ByVal nbxAddress As String)
+
+        ''' <summary>Frees the port, so that the next search can bind it.</summary>
+        Public Sub Close()
+            theClient.Close()
+        End Sub
 
         Private Structure udpstate
             Public u As UdpClient
