@@ -278,7 +278,7 @@ Public Class NBX
         theResponse = theNBX.GetLastResponse
 
         If theResponse = "" Then
-            DoError(NBXError.NBXERROR_NEEDMOREINFO)
+            DoError(NBXError.NBXERROR_NOCONNECT)
             Return NBXError.NBXERROR_NOCONNECT
         End If
 
@@ -384,7 +384,7 @@ Public Class NBX
 
             tempArray = theString.Split(vbCr)
             If tempArray.GetLength(0) < 2 Then
-                If CDRdate > Now Then
+                If StartDate > Now Then
                     DoError(NBXError.NBXERROR_REQFUTUREDATA)
                     Return NBXError.NBXERROR_REQFUTUREDATA
                 Else
@@ -394,13 +394,13 @@ Public Class NBX
             End If
 
             lookvar = 0
-            ReDim theCallData(tempArray.GetUpperBound(0) - 1)
+            Dim newCallData(tempArray.GetUpperBound(0) - 1) As CallDataType
             For Each aCall In tempArray
                 aCall = aCall.Replace(vbCr, String.Empty)
                 aCall = aCall.Replace(vbLf, String.Empty)
                 If aCall <> "" Then
                     tempCallData = (aCall.Replace(Chr(&H22), String.Empty)).Split(",")
-                    With theCallData(lookvar)
+                    With newCallData(lookvar)
                         tempCallData(0) = tempCallData(0).Replace("@", "")
                         tempDateString = tempCallData(0) & " " & tempCallData(14)
                         .theType = Val(tempCallData(5))
@@ -415,6 +415,7 @@ Public Class NBX
                     lookvar += 1
                 End If
             Next
+            theCallData = newCallData
         Catch
 
             DoError(NBXError.NBXERROR_NBXBADRESPONSE)
@@ -520,6 +521,7 @@ Public Class NBX
             theResponse = theRequest.GetResponse
         Catch
 
+            DoError(NBXError.NBXERROR_NBXBADRESPONSE)
             Return ""
 
         End Try
@@ -948,7 +950,7 @@ Public Class NBX
                 theClient.Credentials = New System.Net.NetworkCredential("administrator", nbxAdminPass)
                 If speedDial.Number <> "" Then
                     theAddress = "http://" & nbxAddress & "/sec_cont/system/sysspd.htm?SysSpeedDialList=" & speedDialIndex & _
-                "&NewSpdDialNum=" & speedDial.Number & "&NewAccountCode=" & speedDial.AccountCode & "&SpdDialComment=" & speedDial.Comment.Replace(" ", "+") & "&Modify.x=38&Modify.y=10"
+                "&NewSpdDialNum=" & speedDial.Number & "&NewAccountCode=" & speedDial.AccountCode & "&SpdDialComment=" & WebUtility.UrlEncode(speedDial.Comment) & "&Modify.x=38&Modify.y=10"
                     theAddress = theAddress.Replace("#", "%23")
                 Else
                     theAddress = "http://" & nbxAddress & "/sec_cont/system/sysspd.htm?SysSpeedDialList=" & speedDialIndex & _
@@ -1003,7 +1005,7 @@ Public Class NBX
                     Dim theAddress, returnString As String
                     theClient = New System.Net.WebClient
                     theClient.Credentials = New System.Net.NetworkCredential("administrator", nbxAdminPass)
-                    theAddress = "http://" & nbxAddress & "/sec_cont/users/addcode.htm?AccountCode=" & accountCode.Code & "&AccountName=" & accountCode.Name.Replace(" ", "+") & "&Description=" & accountCode.Description.Replace(" ", "+") & ispublic & "&Ok.x=40&Ok.y=0"
+                    theAddress = "http://" & nbxAddress & "/sec_cont/users/addcode.htm?AccountCode=" & accountCode.Code & "&AccountName=" & WebUtility.UrlEncode(accountCode.Name) & "&Description=" & WebUtility.UrlEncode(accountCode.Description) & ispublic & "&Ok.x=40&Ok.y=0"
                     returnString = theClient.DownloadString(theAddress)
                 Catch
                     Return NBXError.NBXERROR_NBXBADRESPONSE
