@@ -148,10 +148,10 @@ Public Class Telnet : Implements IDisposable
                     doEcho = False
                 End If
 
-            ' Answered with DO SGA whatever the command was.
+            ' A DO SGA is answered with WILL SGA, any other command with DO SGA.
             Case tlntSGA
-                debugPrint("IAC DO SGA")
-                sendstr(Chr(tlntIAC) & Chr(tlntDO) & Chr(tlntSGA))
+                debugPrint(If(cmd = tlntDO, "IAC WILL SGA", "IAC DO SGA"))
+                sendstr(Chr(tlntIAC) & Chr(If(cmd = tlntDO, tlntWILL, tlntDO)) & Chr(tlntSGA))
 
             Case 32
                 'if we receive a termspeed we tell them we don’t know how to.
