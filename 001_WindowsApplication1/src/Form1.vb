@@ -717,7 +717,6 @@ Public Class Form1
                             End If
                         Case Else
                             DoError("There is something funny going on with a webclient at " & request.RemoteEndPoint.Address.ToString)
-                            response.Close()
                     End Select
 
                 Else
@@ -725,6 +724,7 @@ Public Class Form1
                     Me.Invoke(New DoWebRequestDelegate(AddressOf Me.DoWebRequest), requestParts, request, response)
 
                 End If
+                response.Close() 'ends every request, also those that an error branch left unanswered
 
             Loop
         Catch
@@ -1060,7 +1060,6 @@ Public Class Form1
                     output.Close()
                 Case Else
                     DoError("There is something funny going on with a webclient at " & request.RemoteEndPoint.Address.ToString)
-                    response.Close()
             End Select
         ElseIf requestParts(0) = "GO" Then
             Select Case requestParts(1)
@@ -1181,11 +1180,9 @@ Public Class Form1
                     output.Close()
                 Case Else
                     DoError("There is something funny going on with a webclient at " & request.RemoteEndPoint.Address.ToString)
-                    response.Close()
             End Select
         Else
             DoError("There is something funny going on with a webclient at " & request.RemoteEndPoint.Address.ToString)
-            response.Close()
         End If
     End Sub
 
