@@ -65,22 +65,22 @@ Public Class NBX
 
         ptr = 100
 
-        Dim call9 As CallDataType
-        For Each call9 In theCallData
-            If call9.OriginatingName.Length > 50 Then
-                call9.OriginatingName = call9.OriginatingName.Substring(0, 50)
+        Dim aCall As CallDataType
+        For Each aCall In theCallData
+            If aCall.OriginatingName.Length > 50 Then
+                aCall.OriginatingName = aCall.OriginatingName.Substring(0, 50)
             End If
-            If call9.PartyCalled.Length > 50 Then
-                call9.PartyCalled = call9.PartyCalled.Substring(0, 50)
+            If aCall.PartyCalled.Length > 50 Then
+                aCall.PartyCalled = aCall.PartyCalled.Substring(0, 50)
             End If
-            temp(0) = Encoding.ASCII.GetBytes(call9.authCode)
-            temp(1) = Encoding.ASCII.GetBytes(call9.OriginatingExtension)
-            temp(2) = Encoding.ASCII.GetBytes(call9.OriginatingName)
-            temp(3) = Encoding.ASCII.GetBytes(call9.PartyCalled)
-            temp(4) = Encoding.ASCII.GetBytes(CStr(call9.secondDuration))
-            temp(5) = Encoding.ASCII.GetBytes(call9.startTime.ToBinary)
-            temp(6) = Encoding.ASCII.GetBytes(CInt(call9.theType))
-            temp(7) = Encoding.ASCII.GetBytes(call9.DestinationExtension)
+            temp(0) = Encoding.ASCII.GetBytes(aCall.authCode)
+            temp(1) = Encoding.ASCII.GetBytes(aCall.OriginatingExtension)
+            temp(2) = Encoding.ASCII.GetBytes(aCall.OriginatingName)
+            temp(3) = Encoding.ASCII.GetBytes(aCall.PartyCalled)
+            temp(4) = Encoding.ASCII.GetBytes(CStr(aCall.secondDuration))
+            temp(5) = Encoding.ASCII.GetBytes(aCall.startTime.ToBinary)
+            temp(6) = Encoding.ASCII.GetBytes(CInt(aCall.theType))
+            temp(7) = Encoding.ASCII.GetBytes(aCall.DestinationExtension)
             Buffer.BlockCopy(temp(0), 0, CDRarray, ptr, temp(0).GetLength(0))
             ptr += 50
             Buffer.BlockCopy(temp(1), 0, CDRarray, ptr, temp(1).GetLength(0))
@@ -709,7 +709,7 @@ Public Class NBX
                 Exit Property
             End If
             Try
-                Dim theStringa As String, theTZString, isAm As String
+                Dim theString As String, theTZString, isAm As String
                 Dim theClient As New System.Net.WebClient
                 theClient.Credentials = New Net.NetworkCredential("administrator", nbxAdminPass)
                 Dim theAddress As String
@@ -721,15 +721,15 @@ Public Class NBX
                     isAm = "Option2"
                 End If
                 theAddress = "http://" & nbxAddress & "/sec_cont/system/datetime.htm"
-                theStringa = theClient.DownloadString(theAddress)
+                theString = theClient.DownloadString(theAddress)
 
-                lookvar = theStringa.IndexOf("NAME=TimeZone")
-                lookvar = theStringa.IndexOf("SELECTED", lookvar) - 9
-                theTZString = theStringa.Substring(lookvar, 8).Trim
+                lookvar = theString.IndexOf("NAME=TimeZone")
+                lookvar = theString.IndexOf("SELECTED", lookvar) - 9
+                theTZString = theString.Substring(lookvar, 8).Trim
 
 
-                lookvar = theStringa.IndexOf("NAME=DaylightSavings") + 21
-                If theStringa.Substring(lookvar, 1) = "C" Then
+                lookvar = theString.IndexOf("NAME=DaylightSavings") + 21
+                If theString.Substring(lookvar, 1) = "C" Then
                     DSTString = "&DaylightSavings=on"
                 Else
                     DSTString = String.Empty
@@ -737,7 +737,7 @@ Public Class NBX
 
 
                 theAddress = "http://" & nbxAddress & "/sec_cont/system/datetime.htm?Month=" & value.Month & "&Day=" & value.Day & "&Year=" & value.Year & "&Hour=" & value.ToString("%h") & "&Minute=" & value.Minute & "&ampm=" & isAm & "&TimeZone=" & theTZString & DSTString & "&Ok.x=54&Ok.y=10"
-                theStringa = theClient.DownloadString(theAddress)
+                theString = theClient.DownloadString(theAddress)
             Catch
                 lastError = NBXError.NBXERROR_NBXBADRESPONSE
             End Try
