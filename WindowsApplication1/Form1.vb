@@ -623,15 +623,15 @@ Public Class Form1
         Dim bodyBuffer() As Byte
         Dim nextLine As Long
         Try
-            webPages(0) = My.Computer.FileSystem.ReadAllText("main.html")
-            webPages(1) = My.Computer.FileSystem.ReadAllText("addsong.html")
-            webPages(2) = My.Computer.FileSystem.ReadAllText("addmessage.html")
-            webPages(4) = My.Computer.FileSystem.ReadAllText("remmessage.html")
-            webPages(3) = My.Computer.FileSystem.ReadAllText("remsong.html")
-            webPages(5) = My.Computer.FileSystem.ReadAllText("ordermusic.html")
-            webPages(6) = My.Computer.FileSystem.ReadAllText("ordermessage.html")
-            webPages(7) = My.Computer.FileSystem.ReadAllText("scriptgen.html")
-            webPages(8) = My.Computer.FileSystem.ReadAllText("recordmessage.html")
+            webPages(PageCodes.PAGE_MAIN) = My.Computer.FileSystem.ReadAllText("main.html")
+            webPages(PageCodes.PAGE_ADDSONG) = My.Computer.FileSystem.ReadAllText("addsong.html")
+            webPages(PageCodes.PAGE_ADDMESSAGE) = My.Computer.FileSystem.ReadAllText("addmessage.html")
+            webPages(PageCodes.PAGE_REMMESSAGE) = My.Computer.FileSystem.ReadAllText("remmessage.html")
+            webPages(PageCodes.PAGE_REMSONG) = My.Computer.FileSystem.ReadAllText("remsong.html")
+            webPages(PageCodes.PAGE_ORDERMUSIC) = My.Computer.FileSystem.ReadAllText("ordermusic.html")
+            webPages(PageCodes.PAGE_ORDERMESSAGE) = My.Computer.FileSystem.ReadAllText("ordermessage.html")
+            webPages(PageCodes.PAGE_SCRIPTGEN) = My.Computer.FileSystem.ReadAllText("scriptgen.html")
+            webPages(PageCodes.PAGE_RECORDMESSAGE) = My.Computer.FileSystem.ReadAllText("recordmessage.html")
             nbxOhmLogo = My.Computer.FileSystem.ReadAllBytes("nbxohmlogo.jpg")
         Catch
             DoError("There was a problem locating and reading all the files required for the NBX OHM web interface. The NBX OHM web interface could not start.")
@@ -675,7 +675,7 @@ Public Class Form1
                                     output.Write(nbxOhmLogo, 0, nbxOhmLogo.Length)
                                     output.Close()
                                 Case Else
-                                    currentString = webPages(0)
+                                    currentString = webPages(PageCodes.PAGE_MAIN)
                                     Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(currentString)
                                     response.ContentLength64 = buffer.Length
                                     response.AddHeader("cache-request-directive", "no-cache")
@@ -859,7 +859,7 @@ Public Class Form1
                 Case "STARTMUSIC"
                     If Me.TabControl1.SelectedIndex = 0 Then Me.TabControl1.SelectTab(1)
                     DoPlay()
-                    currentString = webPages(0)
+                    currentString = webPages(PageCodes.PAGE_MAIN)
                     Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(currentString)
                     response.ContentLength64 = buffer.Length
                     response.AddHeader("cache-request-directive", "no-cache")
@@ -868,7 +868,7 @@ Public Class Form1
                     output.Close()
                 Case "STOPMUSIC"
                     DoStop()
-                    currentString = webPages(0)
+                    currentString = webPages(PageCodes.PAGE_MAIN)
                     Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(currentString)
                     response.ContentLength64 = buffer.Length
                     response.AddHeader("cache-request-directive", "no-cache")
@@ -882,7 +882,7 @@ Public Class Form1
                         UpMusicButton.Enabled = True
                         DownMusicButton.Enabled = True
                     End If
-                    currentString = webPages(0)
+                    currentString = webPages(PageCodes.PAGE_MAIN)
                     Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(currentString)
                     response.ContentLength64 = buffer.Length
                     response.AddHeader("cache-request-directive", "no-cache")
@@ -897,7 +897,7 @@ Public Class Form1
                         UpMessageButton.Enabled = True
                         DownMessageButton.Enabled = True
                     End If
-                    currentString = webPages(0)
+                    currentString = webPages(PageCodes.PAGE_MAIN)
                     Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(currentString)
                     response.ContentLength64 = buffer.Length
                     response.AddHeader("cache-request-directive", "no-cache")
@@ -912,7 +912,7 @@ Public Class Form1
                     theNBX.GetMessages(Val(MailboxNumberTextBox.Text), MailboxPasswordTextBox.Text, SaveToTextBox.Text, True)
                     Me.StatusTextBox.Text = "Ready."
                     Me.TabControl1.Enabled = True
-                    currentString = webPages(0)
+                    currentString = webPages(PageCodes.PAGE_MAIN)
                     Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(currentString)
                     response.ContentLength64 = buffer.Length
                     response.AddHeader("cache-request-directive", "no-cache")
@@ -941,7 +941,7 @@ Public Class Form1
                         DownMusicButton.Enabled = False
                     End If
                     If wasPlaying And musicList.Items.Count > 0 Then DoPlay()
-                    currentString = webPages(0)
+                    currentString = webPages(PageCodes.PAGE_MAIN)
                     Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(currentString)
                     response.ContentLength64 = buffer.Length
                     response.AddHeader("cache-request-directive", "no-cache")
@@ -959,7 +959,7 @@ Public Class Form1
                         UpMessageButton.Enabled = False
                         DownMessageButton.Enabled = False
                     End If
-                    currentString = webPages(0)
+                    currentString = webPages(PageCodes.PAGE_MAIN)
                     Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(currentString)
                     response.ContentLength64 = buffer.Length
                     response.AddHeader("cache-request-directive", "no-cache")
@@ -977,7 +977,7 @@ Public Class Form1
                         musicList.SelectedIndex = selInd - 1
                     End If
                     Dim i As Integer = 0
-                    currentString = webPages(5)
+                    currentString = webPages(PageCodes.PAGE_ORDERMUSIC)
                     For Each song As String In musicList.Items
                         currentString &= "<br>" & song & " <a href=""CMD_UPSONG_" & Trim(Str(i)) & """>Move Up</a> <a href=""CMD_DOWNSONG_" & Trim(Str(i)) & """>Move Down</a>" & vbCrLf
                         i += 1
@@ -1000,7 +1000,7 @@ Public Class Form1
                         musicList.SelectedIndex = selInd + 1
                     End If
                     Dim i As Integer = 0
-                    currentString = webPages(5)
+                    currentString = webPages(PageCodes.PAGE_ORDERMUSIC)
                     For Each song As String In musicList.Items
                         currentString &= "<br>" & song & " <a href=""CMD_UPSONG_" & Trim(Str(i)) & """>Move Up</a> <a href=""CMD_DOWNSONG_" & Trim(Str(i)) & """>Move Down</a>" & vbCrLf
                         i += 1
@@ -1023,7 +1023,7 @@ Public Class Form1
                         messageList.SelectedIndex = selInd - 1
                     End If
                     Dim i As Integer = 0
-                    currentString = webPages(6)
+                    currentString = webPages(PageCodes.PAGE_ORDERMESSAGE)
                     For Each song As String In messageList.Items
                         currentString &= "<br>" & song & " <a href=""CMD_UPMESSAGE_" & Trim(Str(i)) & """>Move Up</a> <a href=""CMD_DOWNMESSAGE_" & Trim(Str(i)) & """>Move Down</a>" & vbCrLf
                         i += 1
@@ -1046,7 +1046,7 @@ Public Class Form1
                         messageList.SelectedIndex = selInd + 1
                     End If
                     Dim i As Integer = 0
-                    currentString = webPages(6)
+                    currentString = webPages(PageCodes.PAGE_ORDERMESSAGE)
                     For Each song As String In messageList.Items
                         currentString &= "<br>" & song & " <a href=""CMD_UPMESSAGE_" & Trim(Str(i)) & """>Move Up</a> <a href=""CMD_DOWNMESSAGE_" & Trim(Str(i)) & """>Move Down</a>" & vbCrLf
                         i += 1
@@ -1069,7 +1069,7 @@ Public Class Form1
                         currentString &= "></p><font face = ""tahoma""><b>Error:"
                         currentString &= " Please enter the basic settings first.</b></p></font></body></html>"
                     Else
-                        currentString = webPages(8)
+                        currentString = webPages(PageCodes.PAGE_RECORDMESSAGE)
                         currentString = currentString.Replace("MSGMAILBOX", My.Settings.extension)
                     End If
                     Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(currentString)
@@ -1081,7 +1081,7 @@ Public Class Form1
 
                 Case "ADDSONG"
 
-                    currentString = webPages(1)
+                    currentString = webPages(PageCodes.PAGE_ADDSONG)
                     Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(currentString)
                     response.ContentLength64 = buffer.Length
                     Dim output As System.IO.Stream = response.OutputStream
@@ -1089,7 +1089,7 @@ Public Class Form1
                     output.Close()
                     AddSongOrMessage = True
                 Case "ADDMESSAGE"
-                    currentString = webPages(2)
+                    currentString = webPages(PageCodes.PAGE_ADDMESSAGE)
                     Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(currentString)
                     response.ContentLength64 = buffer.Length
                     Dim output As System.IO.Stream = response.OutputStream
@@ -1098,7 +1098,7 @@ Public Class Form1
                     AddSongOrMessage = False
                 Case "REMSONG"
 
-                    currentString = webPages(3)
+                    currentString = webPages(PageCodes.PAGE_REMSONG)
                     For Each song As String In musicList.Items
                         currentString &= "<br><a href=""CMD_REMSONG_" & song & """>" & song & "</a>" & vbCrLf
                     Next
@@ -1111,7 +1111,7 @@ Public Class Form1
                     output.Close()
                 Case "REMMESSAGE"
 
-                    currentString = webPages(4)
+                    currentString = webPages(PageCodes.PAGE_REMMESSAGE)
                     For Each song As String In messageList.Items
                         currentString &= "<br><a href=""CMD_REMMESSAGE_" & song & """>" & song & "</a>" & vbCrLf
                     Next
@@ -1124,7 +1124,7 @@ Public Class Form1
                     output.Close()
                 Case "ORDERMUSIC"
                     Dim i As Integer = 0
-                    currentString = webPages(5)
+                    currentString = webPages(PageCodes.PAGE_ORDERMUSIC)
                     For Each song As String In musicList.Items
                         currentString &= "<br>" & song & " <a href=""CMD_UPSONG_" & Trim(Str(i)) & """>Move Up</a> <a href=""CMD_DOWNSONG_" & Trim(Str(i)) & """>Move Down</a>" & vbCrLf
                         i += 1
@@ -1138,7 +1138,7 @@ Public Class Form1
                     output.Close()
                 Case "ORDERMESSAGE"
                     Dim i As Integer = 0
-                    currentString = webPages(6)
+                    currentString = webPages(PageCodes.PAGE_ORDERMESSAGE)
                     For Each song As String In messageList.Items
                         currentString &= "<br>" & song & " <a href=""CMD_UPMESSAGE_" & Trim(Str(i)) & """>Move Up</a> <a href=""CMD_DOWNMESSAGE_" & Trim(Str(i)) & """>Move Down</a>" & vbCrLf
                         i += 1
@@ -1158,7 +1158,7 @@ Public Class Form1
                         currentString &= "click on the File menu, and click 'Enter Script Settings'</p></font></body></html>"
                     Else
                         Dim fieldData() As String = My.Settings.marketingSettings.Split(Chr(253))
-                        currentString = webPages(7)
+                        currentString = webPages(PageCodes.PAGE_SCRIPTGEN)
                         currentString = currentString.Replace("COMPANYURL", fieldData(0))
                         currentString = currentString.Replace("COMPANYADDRESS", fieldData(1))
                         currentString = currentString.Replace("COMPANYCITY", fieldData(2))
