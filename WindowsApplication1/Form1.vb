@@ -759,12 +759,6 @@ Public Class Form1
         Return returnData
     End Function
 
-    Structure bodyInfo
-        Dim tagName As String
-        Dim fileName As String
-        Dim fileData() As Byte
-    End Structure
-
     'Input: a haystack of a string, an index to start at and a term to search for
     'Output: A string section bounded at start by the index and bounded at the end by the term string
     'Note: if term string falls at index, then it will output a substring of a null length, and carriage positioning will need to be enhanced.
