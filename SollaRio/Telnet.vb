@@ -188,11 +188,11 @@ Public Class Telnet : Implements IDisposable
             Case 38
                 'they send this if they are going to encrypt the data.  We don’t know
                 'anything about encryption, so we don’t want to know.
-                If cmd = 251 Then
-                    ' 251 is WILL and is answered with DONT; "&" is Chr(38).
+                If cmd = tlntWILL Then
+                    ' WILL is answered with DONT; "&" is Chr(38).
                     debugPrint("IAC DONT ENCRYPT")
                     sendstr(Chr(tlntIAC) & Chr(254) & "&")
-                ElseIf cmd = 253 Then
+                ElseIf cmd = tlntDO Then
                     debugPrint("IAC WONT ENCRYPT")
                     sendstr(Chr(tlntIAC) & Chr(tlntWONT) & "&")
                 End If
@@ -227,16 +227,16 @@ Public Class Telnet : Implements IDisposable
                     sendstr(Chr(tlntIAC) & Chr(250) & (Chr(24) & Chr(0) & "ANSI") & Chr(tlntIAC) & Chr(tlntSE))
                 End If
 
-            Case 37
+            Case tlntAUTHENTICATION
                 'The authentication channel is just as bad.
                 If cmd = 250 Then
                     ' 250 is SB; the rest of the server's subnegotiation is not read here and
                     ' reaches WaitFor, where its closing IAC SE is consumed by Negotiate.
                     debugPrint("IAC SB AUTH NULL")
-                    sendstr(Chr(tlntIAC) & Chr(250) & Chr(37) & Chr(0) & Chr(0) & Chr(0) & Chr(tlntIAC) & Chr(tlntSE))
+                    sendstr(Chr(tlntIAC) & Chr(250) & Chr(tlntAUTHENTICATION) & Chr(0) & Chr(0) & Chr(0) & Chr(tlntIAC) & Chr(tlntSE))
                 ElseIf (cmd = tlntDO) Then
                     debugPrint("IAC WILL AUTH")
-                    sendstr(Chr(tlntIAC) & Chr(tlntWILL) & Chr(37))
+                    sendstr(Chr(tlntIAC) & Chr(tlntWILL) & Chr(tlntAUTHENTICATION))
                 End If
 
             Case Else
