@@ -184,10 +184,10 @@ Public Class IMAPMailBox
     'LOCAL STORE READ/WRITE
     Private Sub LoadMessages()
         If My.Computer.FileSystem.FileExists(FQFN) Then
-            Dim fstream = New IO.FileStream(FQFN, IO.FileMode.Open)
+            Dim fstream As New IO.FileStream(FQFN, IO.FileMode.Open)
             Try
                 Dim tempread As New DataContractSerializer(GetType(List(Of message)))
-                messages = DirectCast(tempread.ReadObject(CType(fstream, IO.Stream)), List(Of message))
+                messages = DirectCast(tempread.ReadObject(fstream), List(Of message))
                 fstream.close()
             Catch
                 fstream.close()
@@ -360,10 +360,9 @@ Public Class IMAPMailBox
                     ' Iterates a copy, and the cache index is looked up again for each ID,
                     ' because RemoveAt shifts the positions of later entries.
                     For Each thisMsg As Integer In msgs.ToArray
-                        Dim delmsg As Integer = thisMsg
-                        Dim msgid As Integer = GetMessageByID(delmsg)
+                        Dim msgid As Integer = GetMessageByID(thisMsg)
                         If Not msgid = -1 Then
-                            LowlevelConnection.Send("? UID STORE " & delmsg & ":" & delmsg & " FLAGS (\Deleted \Seen)")
+                            LowlevelConnection.Send("? UID STORE " & thisMsg & ":" & thisMsg & " FLAGS (\Deleted \Seen)")
                             LowlevelConnection.WaitFor(vbCrLf)
                             messages.RemoveAt(msgid)
                             AtLeastOneDeleted = True
@@ -534,7 +533,7 @@ Public Class IMAPMailBox
                     LowlevelConnection.WaitForAll(750)
                     'these ol' bastards got to do one by one
                     Do While unreadMessages.Count > 0
-                        LowlevelConnection.Send("? UID STORE " & CStr(unreadMessages.Item(0)) & " FLAGS ()")
+                        LowlevelConnection.Send("? UID STORE " & unreadMessages.Item(0) & " FLAGS ()")
                         LowlevelConnection.WaitForAll(200)
                         unreadMessages.RemoveAt(0)
                     Loop
