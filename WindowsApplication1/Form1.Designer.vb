@@ -92,8 +92,8 @@ Partial Class Form1
         Me.ExitToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
         Me.EnterScriptSettingsToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.HelpToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ShowHelpToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.RegisterToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.RegisterToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
         Me.AboutToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.messageTimer = New System.Windows.Forms.Timer(Me.components)
         Me.StatusTextBox = New System.Windows.Forms.TextBox()
@@ -860,22 +860,22 @@ Partial Class Form1
         '
         'HelpToolStripMenuItem
         '
-        Me.HelpToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.RegisterToolStripMenuItem, Me.RegisterToolStripMenuItem1, Me.AboutToolStripMenuItem})
+        Me.HelpToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ShowHelpToolStripMenuItem, Me.RegisterToolStripMenuItem, Me.AboutToolStripMenuItem})
         Me.HelpToolStripMenuItem.Name = "HelpToolStripMenuItem"
         Me.HelpToolStripMenuItem.Size = New System.Drawing.Size(40, 20)
         Me.HelpToolStripMenuItem.Text = "Help"
+        '
+        'ShowHelpToolStripMenuItem
+        '
+        Me.ShowHelpToolStripMenuItem.Name = "ShowHelpToolStripMenuItem"
+        Me.ShowHelpToolStripMenuItem.Size = New System.Drawing.Size(137, 22)
+        Me.ShowHelpToolStripMenuItem.Text = "Help..."
         '
         'RegisterToolStripMenuItem
         '
         Me.RegisterToolStripMenuItem.Name = "RegisterToolStripMenuItem"
         Me.RegisterToolStripMenuItem.Size = New System.Drawing.Size(137, 22)
-        Me.RegisterToolStripMenuItem.Text = "Help..."
-        '
-        'RegisterToolStripMenuItem1
-        '
-        Me.RegisterToolStripMenuItem1.Name = "RegisterToolStripMenuItem1"
-        Me.RegisterToolStripMenuItem1.Size = New System.Drawing.Size(137, 22)
-        Me.RegisterToolStripMenuItem1.Text = "Register..."
+        Me.RegisterToolStripMenuItem.Text = "Register..."
         '
         'AboutToolStripMenuItem
         '
@@ -1069,8 +1069,8 @@ Partial Class Form1
     Friend WithEvents WebBrowser1 As System.Windows.Forms.WebBrowser
     Friend WithEvents EnterScriptSettingsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents HelpToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ShowHelpToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents RegisterToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents RegisterToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents AboutToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents RestoreToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents Button1 As System.Windows.Forms.Button

@@ -1200,7 +1200,7 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub RegisterToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RegisterToolStripMenuItem1.Click
+    Private Sub RegisterToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RegisterToolStripMenuItem.Click
         Dim theDialog As New RegisterDialog
         If RegisterDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
             My.Settings.Save()
@@ -1216,7 +1216,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub RegisterToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RegisterToolStripMenuItem.Click
+    Private Sub ShowHelpToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShowHelpToolStripMenuItem.Click
         Dim theDialog As New Form2
         Form2.Tag = Me.helpFile
         Form2.Show()
