@@ -621,7 +621,6 @@ Public Class Form1
         Dim i As Integer
         Dim currentString As String
         Dim bodyBuffer() As Byte
-        Dim nextLine As Long
         Try
             webPages(PageCodes.PAGE_MAIN) = My.Computer.FileSystem.ReadAllText("main.html")
             webPages(PageCodes.PAGE_ADDSONG) = My.Computer.FileSystem.ReadAllText("addsong.html")
@@ -650,7 +649,6 @@ Public Class Form1
                 Dim request As HttpListenerRequest = context.Request
                 Dim response As HttpListenerResponse = context.Response
                 Dim requestString As String
-                nextLine = 0
                 If request.Url.ToString.LastIndexOf("/") = request.Url.ToString.Length - 1 Then
                     requestString = ""
                 Else
@@ -1188,10 +1186,8 @@ Public Class Form1
 
     Private Sub EnterScriptSettingsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EnterScriptSettingsToolStripMenuItem.Click
         Dim theDialog As New ScriptSettingsDialog
-        Dim temp As DialogResult
         messageTimer.Stop()
-        temp = theDialog.ShowDialog
-        If temp = Windows.Forms.DialogResult.OK Then
+        If theDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
             'Do the script update...
             WebBrowser1.Refresh()
         End If
@@ -1201,7 +1197,6 @@ Public Class Form1
     End Sub
 
     Private Sub RegisterToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RegisterToolStripMenuItem.Click
-        Dim theDialog As New RegisterDialog
         If RegisterDialog.ShowDialog = Windows.Forms.DialogResult.OK Then
             My.Settings.Save()
             Application.Exit()
@@ -1217,7 +1212,6 @@ Public Class Form1
     End Sub
 
     Private Sub ShowHelpToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShowHelpToolStripMenuItem.Click
-        Dim theDialog As New Form2
         Form2.Tag = Me.helpFile
         Form2.Show()
     End Sub
