@@ -1,4 +1,3 @@
-Imports Scripting
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -50,7 +49,6 @@ Public Class NBX
 
     Private Sub SaveCallData()
         Dim CDRvar As Byte()
-        Dim CDRdateVar As Byte()
         Dim NoCallsVar As Byte()
         Dim ptr As Long
         Dim temp(7)() As Byte
@@ -182,7 +180,6 @@ Public Class NBX
                 Dim hostname As IPHostEntry
                 Dim ipList() As IPAddress
                 Dim subnet As String
-                Dim x As Integer
                 Dim theFinder As New NBXFinder
 
                 hostname = Dns.GetHostEntry(Environment.MachineName)
@@ -435,7 +432,7 @@ Public Class NBX
 
         Dim fileError As NBXError
         Dim callStack As Stack(Of CallDataType)
-        Dim backupArray(), tempArray() As CallDataType
+        Dim backupArray() As CallDataType
         Dim callFound As Boolean
         Dim arraySize, ptr As Long
 
@@ -1086,7 +1083,6 @@ Public Class NBX
         Private m_address As String
 
         Private theClient As New UdpClient(2096)
-        Private state As New udpstate
 
         Public Sub New()
             theClient.JoinMulticastGroup(System.Net.IPAddress.Parse("224.0.1.59"))
