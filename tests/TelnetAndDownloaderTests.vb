@@ -115,13 +115,12 @@ Imports SollaRio
         server.IsBackground = True
         server.Start()
 
+        ' As in the program, the downloader starts on a window's thread, so its events come back
+        ' there in order.
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
         Dim downloader As New URLDownloader
         Dim statuses As New List(Of String)
-        AddHandler downloader.Status, Sub(status, data)
-                                          SyncLock statuses
-                                              statuses.Add(status.ToString & " " & data)
-                                          End SyncLock
-                                      End Sub
+        AddHandler downloader.Status, Sub(status, data) statuses.Add(status.ToString & " " & data)
         Assert.AreEqual(URLDownloader.DownloaderResponse.DOWNLOADING, downloader.DownloadAsString(site & "page.html"))
         Assert.IsTrue(PumpUntil(Function() statuses.Any(Function(s) s.StartsWith("FINISHED")), 10))
         StringAssert.IsMatch("^DOWNLOADING \d+$", statuses(0))
